@@ -1,0 +1,65 @@
+Imports System.ServiceProcess
+Imports Zallevia.Framework.ExceptionManagement
+Imports Zallevia.Framework.AttributeManagement.Exceptions
+Imports System.IO.File
+
+Module ServiceHelper
+    ' Sends a command to the service
+    Public Function ControlService(ByVal ServiceName As String, ByVal command As Integer, ByVal WaitForFileRefresh As Boolean, ByVal FileName As String) As Boolean
+        Dim svcEventLog As ServiceController
+
+        Try
+            svcEventLog = New ServiceController(ServiceName)
+            ' Any service that is not running or starting, including a paused one, is started
+            ' before the command is sent.
+            If (svcEventLog.Status <> ServiceControllerStatus.Running) And _
+             (svcEventLog.Status <> ServiceControllerStatus.StartPending) Then
+                svcEventLog.Start()
+            End If
+
+            Select Case command
+                Case 0
+                    ' start the service
+                    svcEventLog.Start()
+
+                ' Values outside 0 to 255 send nothing.
+                Case 1 To 255
+                    svcEventLog.ExecuteCommand(command)
+
+            End Select
+
+            ' Only commands 128 and up wait, until the file is deleted; an empty name skips the
+            ' wait.
+            If command >= 128 Then
+                If WaitForFileRefresh Then
+                    If FileName.Length > 0 Then
+                        Dim Start As Long = DateTime.Now.Ticks
+                        While Exists(FileName)
+                            System.Threading.Thread.Sleep(50)
+                            ' Ticks are 100 ns, so 300000000 ticks is 30 seconds, checked every 50
+                            ' ms.
+                            If DateTime.Now.Ticks - Start > 300000000 Then
+                                ' wait for 30 seconds, then give up
+                                Throw New AttributeManagerConfigurationException(StringDecoder.Decode("ᒽᓑᓎᒉᒸᓋᓓᓎᓌᓝᒉᒻᓎᓙᓘᓜᓒᓝᓘᓛᓢᒉᒼᓎᓛᓟᓒᓌᓎᒉᒬᓘᓖᓖᓊᓗᓍᒉᒑ") & command.ToString() & StringDecoder.Decode("ᒒᒉᓝᓒᓖᓎᓍᒉᓘᓞᓝᒉᓖᓘᓗᓒᓝᓘᓛᓒᓗᓐᒉᓝᓑᓎᒉᓏᓒᓕᓎᒕᒉ") & FileName)
+                            End If
+                        End While
+                    End If
+                End If
+            End If
+
+
+            Return True
+        Catch ex As Exception
+            ' Log the error and return failure
+            ExceptionManager.Publish(ex)
+            ' Any failure, including the timeout, is published and returned as False.
+            Return False
+        Finally
+            If svcEventLog Is Nothing = False Then
+                svcEventLog.Close()
+            End If
+        End Try
+
+    End Function
+
+End Module

@@ -1,0 +1,29 @@
+Option Strict On
+
+Imports ZalleviaApplication
+Imports Microsoft.VisualBasic
+Imports ZalleviaObjectRepository
+
+''' <summary>
+''' Possible synchronization status values
+''' </summary>
+Public Enum SynchronizationStatus As Integer
+    ''' <summary>
+    ''' Pending has the implicit value 0, so an unset status defaults to Pending.
+    ''' </summary>
+    Pending
+    Complete
+    Failed
+End Enum
+
+''' <summary>
+''' possible synchronization ItemType vaues
+''' </summary>
+Public Enum ItemType
+    ''' <summary>
+    ''' Numbering starts at 1, so an unset ItemType (0) matches no member.
+    ''' </summary>
+    AllObjects = 1
+    Package = 2
+    SingleObject = 3
+End Enum
