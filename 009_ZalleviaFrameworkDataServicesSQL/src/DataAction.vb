@@ -4,6 +4,10 @@ Imports System.Data.SqlClient
 Imports System.Xml
 Imports Zallevia.Framework.DataServices
 Imports Zallevia.Framework.AttributeManagement
+Imports Zallevia.Framework.DataServices.SQLDataServices
+
+' Callers reach DataAction as Zallevia.Framework.DataServices.DataAction.
+Namespace Global.Zallevia.Framework.DataServices
 
 ''' <MetaDataID>{0d4c1ff4-736d-44ba-ae78-c8228ef3fb81}</MetaDataID>
 <Attribute(GetType(DataAction), "CanUseDefaultTransaction", GetType(Boolean), DefaultValue:="true")> _
@@ -688,4 +692,5 @@ Partial Public Class DataAction
 #End Region
 
 End Class
+End Namespace
 #End If
