@@ -73,7 +73,7 @@ Public NotInheritable Class CultureStringMetadataSingleton
                     Dim c As New MetadataLoader
                     m_tblMetadata = c.GetMetadataDataSet(UserCredential)
                     ' The view covers only the current rows of table 0, sorted on one column.
-                    ' This view is what the CultureStringMetaData constructors receive.
+                    ' The lookup by culture string name searches this view.
                     m_tmpdvMetaData = New DataView(m_tblMetadata.Tables(0), String.Empty, StringDecoder.Decode("ᒷᓊᓖᓎ"), DataViewRowState.CurrentRows)
                 Catch ex As Exception
                     Throw
@@ -123,7 +123,7 @@ Public NotInheritable Class CultureStringMetadataSingleton
         Dim tmpMetaDataData As CultureStringMetaData
         Try
             If CultureStringID > 0 Then
-                tmpMetaDataData = New CultureStringMetaData(CultureStringID, Instance.getMetadataDataView(UserCredential))
+                tmpMetaDataData = New CultureStringMetaData(CultureStringID, Instance.getMetadataDataTable(UserCredential))
                 If CategoryId > 0 AndAlso tmpMetaDataData.CategoryID <> CategoryId Then tmpMetaDataData = Nothing   'only return it, if the category id matches. 
             Else
                 tmpMetaDataData = Nothing
@@ -137,7 +137,7 @@ Public NotInheritable Class CultureStringMetadataSingleton
             oData = oAction.GetDataTable(sSQL, IZalleviaDataAction.DSLCacheSetting.Read)
             If oData.Rows.Count > 0 Then
                 'The ID passed is valid, but we couldn't find it in the cache.  - force a cache reload
-                tmpMetaDataData = New CultureStringMetaData(CultureStringID, Instance(True).getMetadataDataView(UserCredential))
+                tmpMetaDataData = New CultureStringMetaData(CultureStringID, Instance(True).getMetadataDataTable(UserCredential))
             Else
                 'The ID passed in is NOT valid.  Return nothing to denote this.
                 tmpMetaDataData = Nothing
@@ -155,7 +155,7 @@ Public NotInheritable Class CultureStringMetadataSingleton
     ''' they reach the caller.
     ''' </summary>
     Public Function CultureStringMetaData(ByVal BaseString As String, ByVal UserCredential As UserCredentials, ByVal CategoryId As Long) As CultureStringMetaData
-        Dim tmpMetaDataData As New CultureStringMetaData(BaseString, Instance.getMetadataDataView(UserCredential))
+        Dim tmpMetaDataData As New CultureStringMetaData(BaseString, Instance.getMetadataDataTable(UserCredential))
         If CategoryId > 0 AndAlso tmpMetaDataData.CategoryID <> CategoryId Then tmpMetaDataData = Nothing   'only return it, if the category id matches. 
         Return tmpMetaDataData
     End Function

@@ -81,7 +81,7 @@ Public NotInheritable Class EntityLevelMetaData
 
       ' Rows.Find returns Nothing when no row has this key, so a missing entity and a failed
       ' lookup look the same to the caller.
-      drFound = dt.Rows.Find(EntityName)
+      drFound = dt.Rows.Find(s)
 
     Catch ex As Exception
       ExceptionManager.Publish(ex)
@@ -647,11 +647,11 @@ Public NotInheritable Class EntityLevelMetaData
   Public ReadOnly Property Fields() As EntityFieldMetaDataList
     Get
       ' Built on first access and cached. Dt must belong to a ZalleviaDataSet whose table at index
-      ' 1 holds the entity fields, and the DataSet must define the "Entity Fields" relation.
-      ' Otherwise the cast, the table access or GetChildRows fails here.
+      ' 1 holds the entity fields, and the DataSet must define the relation from table 0 to table 1
+      ' that MetadataSchemaBuilder adds. Otherwise the cast, the table access or GetChildRows fails.
       If mEntityFields Is Nothing Then
         ' initialize the EntityFieldMetaDataList for this entity:
-        mEntityFields = New EntityFieldMetaDataList(Me, CType(mEntitiesDataTable.DataSet, ZalleviaDataSet).Tables(1), Me.ID, Me.CurrentRow.GetChildRows("Entity Fields"))
+        mEntityFields = New EntityFieldMetaDataList(Me, CType(mEntitiesDataTable.DataSet, ZalleviaDataSet).Tables(1), Me.ID, Me.CurrentRow.GetChildRows(StringDecoder.Decode("ᒮᓗᓝᓒᓝᓢᒯᓒᓎᓕᓍᓜ")))
       End If
       Return mEntityFields
     End Get
@@ -684,11 +684,11 @@ Public NotInheritable Class EntityLevelMetaData
   ''' </summary> 
   Public ReadOnly Property BaseViews() As EntityBaseViewMetaDataList
     Get
-      ' Lazily built from the table at index 4 and the "Entity BaseViews" relation, then cached
+      ' Lazily built from the table at index 4 and its relation from table 0, then cached
       ' for the life of this instance.
       If Me.mBaseviews Is Nothing Then
         ' initialize the EntityBaseViewMetaDataList for this entity:
-        mBaseviews = New EntityBaseViewMetaDataList(Me, CType(mEntitiesDataTable.DataSet, ZalleviaDataSet).Tables(4), Me.ID, Me.CurrentRow.GetChildRows("Entity BaseViews"))
+        mBaseviews = New EntityBaseViewMetaDataList(Me, CType(mEntitiesDataTable.DataSet, ZalleviaDataSet).Tables(4), Me.ID, Me.CurrentRow.GetChildRows(StringDecoder.Decode("ᒮᓗᓝᓒᓝᓢᒫᓊᓜᓎᒿᓒᓎᓠᓜ")))
       End If
       Return mBaseviews
     End Get
@@ -699,11 +699,10 @@ Public NotInheritable Class EntityLevelMetaData
   ''' </summary> 
   Public ReadOnly Property FullTextIndexFilters() As EntityFullTextIndexFilterList
     Get
-      ' Lazily built from the table at index 10 and the "Entity Full Text Index Filters" relation,
-      ' then cached.
+      ' Lazily built from the table at index 10 and its relation from table 0, then cached.
       If Me.mFullTextIndexFilters Is Nothing Then
         ' initialize the EntityFullTextIndexFilterList for this entity:
-        mFullTextIndexFilters = New EntityFullTextIndexFilterList(Me, CType(mEntitiesDataTable.DataSet, ZalleviaDataSet).Tables(10), Me.ID, Me.CurrentRow.GetChildRows("Entity Full Text Index Filters"))
+        mFullTextIndexFilters = New EntityFullTextIndexFilterList(Me, CType(mEntitiesDataTable.DataSet, ZalleviaDataSet).Tables(10), Me.ID, Me.CurrentRow.GetChildRows(StringDecoder.Decode("ᒮᓗᓝᓒᓝᓢᒯᓞᓕᓕᒽᓎᓡᓝᒲᓗᓍᓎᓡᒯᓒᓕᓝᓎᓛᓜ")))
       End If
       Return mFullTextIndexFilters
     End Get
@@ -714,11 +713,10 @@ Public NotInheritable Class EntityLevelMetaData
   ''' </summary> 
   Public ReadOnly Property DefaultBaseViews() As EntityDefaultBaseViewMetaDataList
     Get
-      ' Lazily built from the table at index 9 and the "Entity DefaultBaseViews" relation, then
-      ' cached.
+      ' Lazily built from the table at index 9 and its relation from table 0, then cached.
       If Me.mEntityDefaultBaseviews Is Nothing Then
         ' initialize the EntityDefaultBaseViewMetaDataList for this entity:
-        mEntityDefaultBaseviews = New EntityDefaultBaseViewMetaDataList(Me, CType(mEntitiesDataTable.DataSet, ZalleviaDataSet).Tables(9), Me.ID, Me.CurrentRow.GetChildRows("Entity DefaultBaseViews"))
+        mEntityDefaultBaseviews = New EntityDefaultBaseViewMetaDataList(Me, CType(mEntitiesDataTable.DataSet, ZalleviaDataSet).Tables(9), Me.ID, Me.CurrentRow.GetChildRows(StringDecoder.Decode("ᒮᓗᓝᓒᓝᓢᒭᓎᓏᓊᓞᓕᓝᒫᓊᓜᓎᒿᓒᓎᓠᓜ")))
       End If
       Return mEntityDefaultBaseviews
     End Get

@@ -5,7 +5,7 @@ Imports Zallevia.Framework.DataServices
 ''' </summary>
 ''' <remarks>This class is not intended for direct instantiation.</remarks>
 ''' <exclude/>
-Friend NotInheritable Class MetadataLoader
+Friend NotInheritable Class EntityMetadataLoader
     ''' <summary>
     ''' Loads entities metadata and returns it as a DataSet
     ''' </summary>

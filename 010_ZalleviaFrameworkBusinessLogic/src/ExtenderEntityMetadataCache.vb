@@ -70,12 +70,8 @@ Public Class ExtenderEntityMetaDataCache
                                     "WHERE [ZalleviaExtenderEntityDatabase] = '" & Me.m_da.UserCredentials.EntitiesDatabase.Replace("'", "''") & _
                                     "' ORDER BY [ZalleviaEntityID]"
 
+            ' An entity may have several extender entities, so ZalleviaEntityID is no key.
             Me.m_dtExtenderEntityMetadata = Me.m_da.GetDataTable(strSql, IZalleviaDataAction.DSLCacheSetting.UseAppCache)
-
-            ' Rows.Find in GetExtenderEntities needs this primary key on ZalleviaEntityID.
-            Dim PrimaryKeysData(0) As DataColumn
-            PrimaryKeysData(0) = m_dtExtenderEntityMetadata.Columns("ZalleviaEntityID")
-            m_dtExtenderEntityMetadata.PrimaryKey = PrimaryKeysData
 
         Catch ex As Exception
             ExceptionManager.Publish(ex)
@@ -123,7 +119,7 @@ Public Class ExtenderEntityMetaDataCache
             ' Reads through the shared instance rather than Me, so after a refresh it sees the
             ' newest table. The credentials matter only if no instance exists yet.
             Dim objExtenderEntityMetaDataCache As ExtenderEntityMetaDataCache = ExtenderEntityMetaDataCache.Instance(Me.DataAction.UserCredentials)
-            Dim row As DataRow = objExtenderEntityMetaDataCache.Table.Rows.Find(EntityID)
+            Dim row As DataRow = objExtenderEntityMetaDataCache.Table.Select("ZalleviaEntityID=" & EntityID).FirstOrDefault()
             If row IsNot Nothing Then
                 ' Walks forward from the found row while the ID still matches. It stops at the
                 ' first different ID or at the end of the table, and depends on the ORDER BY in

@@ -7,4 +7,5 @@ Public Enum FieldGenericDataType
     DateTime
     Time
     FullTextIndex
+    LongDateTime
 End Enum

@@ -84,7 +84,7 @@ Friend Class MetadataLoader
 
             ' The variables r0_2 and r1_3 are reused. ds.Relations keeps each relation after Add,
             ' so overwriting the variable loses nothing.
-            r0_2 = New DataRelation(RELATION_RECORD_APPLIACTIONENTITY, relColParent, relColChild)
+            r0_2 = New DataRelation(RELATION_RECORD_APPLIACTIONENTITY, relColParent, relColChild(0))
             ds.Relations.Add(r0_2)
 
             ''-----------------CULTURESTING TO CULTURESTRING CATEGORY-------------
@@ -100,7 +100,7 @@ Friend Class MetadataLoader
             relColChild = New DataColumn(0) {}
             relColChild(0) = ds.Tables(3).Columns(CULTURESTRING_CATEGORY_FIELD_ID)
 
-            r1_3 = New DataRelation(RELATION_RECORD_CULTURESTRING_FIELD, relColParent, relColChild)
+            r1_3 = New DataRelation(RELATION_RECORD_CULTURESTRING_FIELD, relColParent, relColChild(0))
             ds.Relations.Add(r1_3)
 
             ''-----------------SPECIFY APPLICATION ENTITY ID FIELD AS THE PRIMARY KEY---------

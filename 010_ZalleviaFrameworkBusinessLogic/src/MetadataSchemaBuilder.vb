@@ -94,27 +94,27 @@ Friend NotInheritable Class MetadataSchemaBuilder
             ds.Relations.Add(New DataRelation(StringDecoder.Decode("ᒮᓗᓝᓒᓝᓢᒫᓊᓜᓎᒿᓒᓎᓠᓜ"), ds.Tables(0).Columns(StringDecoder.Decode("ᒲᒭ")), ds.Tables(4).Columns(StringDecoder.Decode("ᒮᓗᓝᓒᓝᓢᒲᒭ"))))
 
             Table5KeyCol = New DataColumn(1) {}
-            Table4KeyCol(0) = ds.Tables(5).Columns(StringDecoder.Decode("ᒮᓗᓝᓒᓝᓢᒫᓊᓜᓎᒿᓒᓎᓠᒲᒭ"))
-            Table4KeyCol(1) = ds.Tables(5).Columns(StringDecoder.Decode("ᒷᓊᓖᓎ"))
+            Table5KeyCol(0) = ds.Tables(5).Columns(StringDecoder.Decode("ᒮᓗᓝᓒᓝᓢᒫᓊᓜᓎᒿᓒᓎᓠᒲᒭ"))
+            Table5KeyCol(1) = ds.Tables(5).Columns(StringDecoder.Decode("ᒷᓊᓖᓎ"))
             ds.Tables(5).PrimaryKey = Table5KeyCol
             ds.Relations.Add(New DataRelation(StringDecoder.Decode("ᒮᓗᓝᓒᓝᓢᒫᓊᓜᓎᒿᓒᓎᓠᒯᓒᓎᓕᓍᓜ"), ds.Tables(4).Columns(StringDecoder.Decode("ᒲᒭ")), ds.Tables(5).Columns(StringDecoder.Decode("ᒮᓗᓝᓒᓝᓢᒫᓊᓜᓎᒿᓒᓎᓠᒲᒭ"))))
 
             Table6KeyCol = New DataColumn(1) {}
-            Table4KeyCol(0) = ds.Tables(6).Columns(StringDecoder.Decode("ᒮᓗᓝᓒᓝᓢᒫᓊᓜᓎᒿᓒᓎᓠᒲᒭ"))
-            Table4KeyCol(1) = ds.Tables(6).Columns(StringDecoder.Decode("ᒼᓎᓚᓞᓎᓗᓌᓎ"))
-            ds.Tables(6).PrimaryKey = Table5KeyCol
+            Table6KeyCol(0) = ds.Tables(6).Columns(StringDecoder.Decode("ᒮᓗᓝᓒᓝᓢᒫᓊᓜᓎᒿᓒᓎᓠᒲᒭ"))
+            Table6KeyCol(1) = ds.Tables(6).Columns(StringDecoder.Decode("ᒼᓎᓚᓞᓎᓗᓌᓎ"))
+            ds.Tables(6).PrimaryKey = Table6KeyCol
             ds.Relations.Add(New DataRelation(StringDecoder.Decode("ᒮᓗᓝᓒᓝᓢᒫᓊᓜᓎᒿᓒᓎᓠᒯᓒᓕᓝᓎᓛᓜ"), ds.Tables(4).Columns(StringDecoder.Decode("ᒲᒭ")), ds.Tables(6).Columns(StringDecoder.Decode("ᒮᓗᓝᓒᓝᓢᒫᓊᓜᓎᒿᓒᓎᓠᒲᒭ"))))
 
             Table7KeyCol = New DataColumn(1) {}
-            Table4KeyCol(0) = ds.Tables(7).Columns(StringDecoder.Decode("ᒮᓗᓝᓒᓝᓢᒫᓊᓜᓎᒿᓒᓎᓠᒲᒭ"))
-            Table4KeyCol(1) = ds.Tables(7).Columns(StringDecoder.Decode("ᒼᓎᓚᓞᓎᓗᓌᓎ"))
-            ds.Tables(7).PrimaryKey = Table5KeyCol
+            Table7KeyCol(0) = ds.Tables(7).Columns(StringDecoder.Decode("ᒮᓗᓝᓒᓝᓢᒫᓊᓜᓎᒿᓒᓎᓠᒲᒭ"))
+            Table7KeyCol(1) = ds.Tables(7).Columns(StringDecoder.Decode("ᒼᓎᓚᓞᓎᓗᓌᓎ"))
+            ds.Tables(7).PrimaryKey = Table7KeyCol
             ds.Relations.Add(New DataRelation(StringDecoder.Decode("ᒮᓗᓝᓒᓝᓢᒫᓊᓜᓎᒿᓒᓎᓠᒾᓜᓎᓛᒹᓎᓛᓖᓒᓜᓜᓒᓘᓗᓜ"), ds.Tables(4).Columns(StringDecoder.Decode("ᒲᒭ")), ds.Tables(7).Columns(StringDecoder.Decode("ᒮᓗᓝᓒᓝᓢᒫᓊᓜᓎᒿᓒᓎᓠᒲᒭ"))))
 
             Table8KeyCol = New DataColumn(1) {}
-            Table4KeyCol(0) = ds.Tables(8).Columns(StringDecoder.Decode("ᒮᓗᓝᓒᓝᓢᒫᓊᓜᓎᒿᓒᓎᓠᒲᒭ"))
-            Table4KeyCol(1) = ds.Tables(8).Columns(StringDecoder.Decode("ᒼᓎᓚᓞᓎᓗᓌᓎ"))
-            ds.Tables(8).PrimaryKey = Table5KeyCol
+            Table8KeyCol(0) = ds.Tables(8).Columns(StringDecoder.Decode("ᒮᓗᓝᓒᓝᓢᒫᓊᓜᓎᒿᓒᓎᓠᒲᒭ"))
+            Table8KeyCol(1) = ds.Tables(8).Columns(StringDecoder.Decode("ᒼᓎᓚᓞᓎᓗᓌᓎ"))
+            ds.Tables(8).PrimaryKey = Table8KeyCol
             ds.Relations.Add(New DataRelation(StringDecoder.Decode("ᒮᓗᓝᓒᓝᓢᒫᓊᓜᓎᒿᓒᓎᓠᒰᓛᓘᓞᓙᒹᓎᓛᓖᓒᓜᓜᓒᓘᓗᓜ"), ds.Tables(4).Columns(StringDecoder.Decode("ᒲᒭ")), ds.Tables(8).Columns(StringDecoder.Decode("ᒮᓗᓝᓒᓝᓢᒫᓊᓜᓎᒿᓒᓎᓠᒲᒭ"))))
 
             Table9KeyCol = New DataColumn(1) {}

@@ -94,7 +94,7 @@ Public NotInheritable Class MetadataSingleton
         If UserCredential IsNot Nothing Then m_UserCredential = UserCredential
         Dim tmpMetaDataData As EntityLevelMetaData
         Try
-            tmpMetaDataData = New EntityLevelMetaData(EntityName, Instance.getMetadataDataSet(UserCredential), UserCredential)
+            tmpMetaDataData = New EntityLevelMetaData(EntityName, Instance.getMetadataDataTable(UserCredential), UserCredential)
         Catch
             ' Reached on any failure to build the entry. The database is queried for the name
             ' so that a reload happens only for names that exist.
@@ -104,7 +104,7 @@ Public NotInheritable Class MetadataSingleton
             oData = oAction.GetDataTable(sSQL, IZalleviaDataAction.DSLCacheSetting.Read)
             If oData.Rows.Count > 0 Then
                 'The name passed is valid, but we couldn't find it in the cache.  - force a cache reload
-                tmpMetaDataData = New EntityLevelMetaData(EntityName, Instance(True).getMetadataDataSet(UserCredential), UserCredential)
+                tmpMetaDataData = New EntityLevelMetaData(EntityName, Instance(True).getMetadataDataTable(UserCredential), UserCredential)
             Else
                 'The entity name passed in is NOT valid.
                 Throw
@@ -140,7 +140,7 @@ Public NotInheritable Class MetadataSingleton
             Next
             ' If in DB, let constructor get it
             If blnIsInTable AndAlso tmpEntityRow IsNot Nothing Then
-                tmpMetaData = New EntityLevelMetaData(tmpEntityRow, Instance.getMetadataDataSet(UserCredential), UserCredential)
+                tmpMetaData = New EntityLevelMetaData(tmpEntityRow, Instance.getMetadataDataTable(UserCredential), UserCredential)
             Else
                 If Not ForceRefresh Then
                     'If not forcing a refresh call this procedure recursively to force a refresh of the metadata once here.

@@ -395,6 +395,33 @@ Public Module CultureUtility
         Return bRet
     End Function
 
+    ''' <summary>
+    ''' The string of culture string CultureStringID in the culture of UserCredentials: its local
+    ''' string for that culture, else its base string, else BaseString when the culture string
+    ''' cannot be read.
+    ''' </summary>
+    Public Function GetCultureLocal(ByVal CultureStringID As Long, _
+                                       ByVal BaseString As String, _
+                                       ByVal UserCredentials As UserCredentials) As String
+        Try
+            Dim cm As CultureStringMetaData = CultureStringMetadataSingleton.Instance(False).CultureStringMetaData(CultureStringID, UserCredentials)
+            If cm IsNot Nothing Then
+                Return ProcessString(cm.GetCultureLocalString(CultureStringID, If(UserCredentials Is Nothing, -1L, UserCredentials.CultureID)))
+            End If
+        Catch ex As Exception
+            LogCultStrError(ex.Message + " while getting culture string " + CultureStringID.ToString)
+        End Try
+        Return ProcessString(BaseString)
+    End Function
+
+    ''' <summary>
+    ''' The same lookup for callers that hold no credentials: the credentials last given to
+    ''' MetadataSingleton are used.
+    ''' </summary>
+    Public Function GetCultureLocal(ByVal CultureStringID As Long) As String
+        Return GetCultureLocal(CultureStringID, "", MetadataSingleton.UserCredentials)
+    End Function
+
     ''' <summary>functi  that attept to return the localized string of the display name</summary>
     ''' <param name="CultureStringID">the identifier of the strinfg</param>
     ''' <param name="CultureID">identifier of the coulture we will search in</param>
@@ -446,9 +473,8 @@ Public Module CultureUtility
             ' now, we will get a culture string using CultureStringMetadataSingleton, 
             ' we'll use a csmd with passed value.
             Dim s As String = GetCultureLocal(CultureStringID, CultureID, UserCredentials)
-            ' Only Nothing falls back to DisplayName. An empty string from a miss or a failure
-            ' is returned as the display name.
-            If s Is Nothing Then
+            ' Nothing, or the empty string of a miss or a failure, falls back to DisplayName.
+            If String.IsNullOrEmpty(s) Then
                 Return DisplayName
             Else
                 Return s
