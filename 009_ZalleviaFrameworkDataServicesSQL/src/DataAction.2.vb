@@ -18,6 +18,26 @@ Namespace Global.Zallevia.Framework.DataServices
             Return FirstTable(GetDataSet(SQL, CommandType, Parameters, QueryTimeout, IZalleviaDataAction.DSLCacheSetting.BaseOnTableAttributes, TransactionID, Constants.DATATABLE_OPERATION_EXCEPTION))
         End Function
 
+        Public Function GetDataTableParameterized(ByVal SQL As String, ByVal Parameters() As System.Data.IDataParameter, ByVal CacheSetting As IZalleviaDataAction.DSLCacheSetting) As System.Data.DataTable Implements IZalleviaDataAction.GetDataTableParameterized
+            Return GetDataTableParametrized(SQL, CommandType.Text, Parameters)
+        End Function
+
+        Public Function GetDataParameter(ByVal Name As String, ByVal DataType As System.Data.SqlDbType, ByVal Size As Integer, ByVal Value As Object, ByVal Direction As System.Data.ParameterDirection) As System.Data.IDataParameter Implements IZalleviaDataAction.GetDataParameter
+            Dim Parameter As IDataParameter = GetDataParameter(Name, DataType, Size, Value)
+            Parameter.Direction = Direction
+            Return Parameter
+        End Function
+
+        Public Function CreateParams(ByVal Count As Integer) As System.Data.IDataParameter() Implements IZalleviaDataAction.CreateParams
+            Return New IDataParameter(Count - 1) {}
+        End Function
+
+        Public ReadOnly Property tsParameterPrefix() As String Implements IZalleviaDataAction.tsParameterPrefix
+            Get
+                Return "@"
+            End Get
+        End Property
+
         ''' <summary>
         ''' Every result set of the command, as the tables of a ZalleviaDataSet. The data layer keeps
         ''' no cache, so the cache setting does not change what is read.
@@ -105,6 +125,10 @@ Namespace Global.Zallevia.Framework.DataServices
                     Throw New ZalleviaDataLoginException(ex.Number, 260, ex.Message, SQL, mConnectionString, ex)
                 ElseIf ex.Number = 17 Then
                     Throw New ZalleviaDataNoServerException(ex.Number, 260, ex.Message, SQL, mConnectionString, ex)
+                ElseIf ex.Number = 547 Then
+                    Throw New CheckConstraintViolation(ex.Number, 280, ex.Message, SQL, mConnectionString, ex)
+                ElseIf ex.Number = 2627 OrElse ex.Number = 2601 Then
+                    Throw New ZalleviaDataUniqueKeyConstraintViolation(ex.Number, 280, ex.Message, SQL, mConnectionString, ex)
                 End If
                 Throw New ZalleviaDataException(ex.Number, 280, Constants.GetResourceString(FailureKey) & " " & ex.Message, SQL, mConnectionString, ex)
             Finally

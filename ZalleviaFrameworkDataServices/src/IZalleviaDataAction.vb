@@ -43,6 +43,8 @@ Public Interface IZalleviaDataAction
     Function GetDataTableParametrized(ByVal SQL As String, ByVal CommandType As System.Data.CommandType, ByVal Parameters() As System.Data.IDataParameter) As System.Data.DataTable
     Function GetDataTableParametrized(ByVal SQL As String, ByVal CommandType As System.Data.CommandType, ByVal Parameters() As System.Data.IDataParameter, ByVal QueryTimeout As Integer) As System.Data.DataTable
     Function GetDataTableParametrized(ByVal SQL As String, ByVal CommandType As System.Data.CommandType, ByVal Parameters() As System.Data.IDataParameter, ByVal TransactionID As String) As System.Data.DataTable
+    ''' <summary>A parameterised SQL text query, as GetDataTableParametrized with CommandType.Text.</summary>
+    Function GetDataTableParameterized(ByVal SQL As String, ByVal Parameters() As System.Data.IDataParameter, ByVal CacheSetting As DSLCacheSetting) As System.Data.DataTable
     Function GetDataSet(ByVal SQL As String) As System.Data.DataSet
     Function GetDataSet(ByVal SQL As String, ByVal TransactionID As String) As System.Data.DataSet
     Function GetDataSet(ByVal SQL As String, ByVal QueryTimeout As Integer) As System.Data.DataSet
@@ -101,6 +103,11 @@ Public Interface IZalleviaDataAction
     Function GetDataParameter(ByVal Name As String, ByVal Value As Object) As System.Data.IDataParameter
     Function GetDataParameter(ByVal Name As String, ByVal DataType As System.Data.SqlDbType, ByVal Value As Object) As System.Data.IDataParameter
     Function GetDataParameter(ByVal Name As String, ByVal DataType As System.Data.SqlDbType, ByVal Size As Integer, ByVal Value As Object) As System.Data.IDataParameter
+    Function GetDataParameter(ByVal Name As String, ByVal DataType As System.Data.SqlDbType, ByVal Size As Integer, ByVal Value As Object, ByVal Direction As System.Data.ParameterDirection) As System.Data.IDataParameter
+    ''' <summary>An empty parameter array of Count entries, to fill with GetDataParameter.</summary>
+    Function CreateParams(ByVal Count As Integer) As System.Data.IDataParameter()
+    ''' <summary>The character that starts a parameter name in the SQL text.</summary>
+    ReadOnly Property tsParameterPrefix() As String
     ReadOnly Property UserCredentials() As UserCredentials
     Function BeginTransaction() As String
     Function BeginTransaction(ByVal TransactionID As String) As String

@@ -115,3 +115,37 @@ Public Class ZalleviaDataNoTransactionException
         End Get
     End Property
 End Class
+
+''' <summary>
+''' The statement conflicted with a check, foreign key or other constraint (SQL Server error 547).
+''' AdditionalInformation carries what the caller learns about the constraint.
+''' </summary>
+<Serializable()> _
+Public Class CheckConstraintViolation
+    Inherits ZalleviaDataException
+
+    Private mAdditionalInformation As New System.Collections.Specialized.NameValueCollection
+
+    Public Sub New(ByVal ErrorNumber As Integer, ByVal Severity As Integer, ByVal Message As String, ByVal SQL As String, ByVal ConnectionString As String, ByVal InnerException As Exception)
+        MyBase.New(ErrorNumber, Severity, Message, SQL, ConnectionString, InnerException)
+    End Sub
+
+    Public ReadOnly Property AdditionalInformation() As System.Collections.Specialized.NameValueCollection
+        Get
+            Return mAdditionalInformation
+        End Get
+    End Property
+End Class
+
+''' <summary>
+''' The statement would have written a duplicate key into a unique index or constraint (SQL Server
+''' errors 2627 and 2601).
+''' </summary>
+<Serializable()> _
+Public Class ZalleviaDataUniqueKeyConstraintViolation
+    Inherits ZalleviaDataException
+
+    Public Sub New(ByVal ErrorNumber As Integer, ByVal Severity As Integer, ByVal Message As String, ByVal SQL As String, ByVal ConnectionString As String, ByVal InnerException As Exception)
+        MyBase.New(ErrorNumber, Severity, Message, SQL, ConnectionString, InnerException)
+    End Sub
+End Class

@@ -1,0 +1,183 @@
+-- 007 ObjectRepository ------------------------------------------------------------------------
+-- The object repository of 007: packages and their objects, the two metadata procedures that
+-- 007's ObjectRepositoryMetaDataCache calls, and the two views its ObjectFileBrowser lists.
+-- 007's other procedures and columns are named in hidden text and are not served. The column
+-- names of the metadata rows are 007's own plain names (clsObjectRepository), and both procedures
+-- give the same columns in the same order (the cache copies a row by position).
+CREATE TABLE ObjectPackages (
+    ID int NOT NULL PRIMARY KEY,
+    Name nvarchar(50) NOT NULL,
+    ContextID int NOT NULL DEFAULT -1,
+    DownloadPath nvarchar(255) NOT NULL DEFAULT '',
+    ContextDownloadPath nvarchar(255) NOT NULL DEFAULT '',
+    PackageProcess nvarchar(50) NOT NULL DEFAULT '')
+GO
+CREATE TABLE ObjectRepositoryObjects (
+    ID int NOT NULL PRIMARY KEY,
+    Name nvarchar(50) NOT NULL,
+    ObjectPackageID int NOT NULL REFERENCES ObjectPackages (ID),
+    ObjectTypeID int NOT NULL DEFAULT 1,
+    Access nvarchar(20) NOT NULL DEFAULT 'DBBLOB',
+    ObjectAccessMethodID int NOT NULL DEFAULT 4,
+    AlwaysCheckForUpdates bit NOT NULL DEFAULT 0,
+    AutoRegister bit NOT NULL DEFAULT 0,
+    RegCmd nvarchar(255) NOT NULL DEFAULT '',
+    HasRelatedObjects bit NOT NULL DEFAULT 0,
+    ActualCount bigint NOT NULL DEFAULT 0,
+    Bytes bigint NOT NULL DEFAULT 0,
+    LocalName nvarchar(255) NOT NULL,
+    DownloadPath nvarchar(255) NOT NULL DEFAULT '',
+    ServerLocation nvarchar(255) NOT NULL DEFAULT '',
+    ServerResource nvarchar(255) NOT NULL DEFAULT '',
+    InternalVersion nvarchar(20) NOT NULL DEFAULT '1')
+GO
+CREATE VIEW vwObjectPackages AS
+    SELECT ID, Name, ContextID FROM ObjectPackages
+GO
+CREATE VIEW vwObjectRepositoryObjects AS
+    SELECT ID, Name, ObjectPackageID, ObjectTypeID FROM ObjectRepositoryObjects
+GO
+CREATE VIEW vwObjectRepositoryMetaData AS
+    SELECT o.ID, o.Name AS ObjectName, p.Name AS PackageName, o.Access, o.ObjectAccessMethodID,
+           o.AlwaysCheckForUpdates, o.AutoRegister, o.RegCmd, p.PackageProcess, o.HasRelatedObjects,
+           o.ActualCount, o.Bytes, o.LocalName, o.DownloadPath, p.ContextDownloadPath,
+           p.DownloadPath AS PackageDownloadPath, o.ServerLocation, o.ServerResource,
+           o.InternalVersion, o.ObjectTypeID
+    FROM ObjectRepositoryObjects o JOIN ObjectPackages p ON p.ID = o.ObjectPackageID
+GO
+CREATE PROCEDURE spApp_ObjectRepositoryGetAllMetaData AS
+    SELECT * FROM vwObjectRepositoryMetaData
+GO
+CREATE PROCEDURE spApp_ObjectRepositoryGet @ID int AS
+    SELECT * FROM vwObjectRepositoryMetaData WHERE ID = @ID
+GO
+
+-- 001 Application -------------------------------------------------------------------------------
+-- The entity of the applications (base view vwApplications), whose records 001's tests name and
+-- look up.
+CREATE TABLE Applications (
+    ID bigint NOT NULL PRIMARY KEY,
+    Name nvarchar(100) NOT NULL)
+GO
+CREATE VIEW vwApplications AS
+    SELECT ID, Name FROM Applications
+GO
+INSERT INTO Applications (ID, Name) VALUES (1, 'Sales')
+INSERT INTO Applications (ID, Name) VALUES (2, 'Service Desk')
+GO
+-- The plug-ins of each entity (EntityInfo.GetEntityPlugIn): type 1 viewer, 2 data, 3 duplicate
+-- check, 4 extension, 5 verification, 6 find, 7 merge. The data plug-in of Applications (entity
+-- 1) names an assembly and no class.
+CREATE TABLE EntityPlugIns (
+    ID bigint NOT NULL PRIMARY KEY,
+    EntityID bigint NOT NULL,
+    PlugInTypeID int NOT NULL,
+    PlugInTypeName nvarchar(50) NOT NULL,
+    ObjectName nvarchar(255) NOT NULL DEFAULT '',
+    ObjectTypeID int NOT NULL DEFAULT 0,
+    AssemblyName nvarchar(255) NOT NULL DEFAULT '',
+    ClassName nvarchar(255) NOT NULL DEFAULT '')
+GO
+CREATE VIEW vwEntityPlugIns AS
+    SELECT EntityID, PlugInTypeID, PlugInTypeName, ObjectName, ObjectTypeID, AssemblyName, ClassName FROM EntityPlugIns
+GO
+INSERT INTO EntityPlugIns (ID, EntityID, PlugInTypeID, PlugInTypeName, AssemblyName) VALUES (1, 1, 2, 'Data', 'ZalleviaApplicationsData')
+GO
+-- The permissions of each user on each entity (EntityInfo.GetPermissions; GetAttachmentPermissions
+-- also passes @CategoryID). User 1 may do everything with Applications: the licence check still
+-- decides.
+CREATE TABLE EntityUserPermissions (
+    EntityID bigint NOT NULL,
+    UserID bigint NOT NULL,
+    [Read] bit NOT NULL,
+    [Create] bit NOT NULL,
+    [Edit] bit NOT NULL,
+    [Delete] bit NOT NULL,
+    Merge bit NOT NULL,
+    ObjectViewer bit NOT NULL,
+    ApplyInPlaceEditing bit NOT NULL,
+    InPlaceEditingStartLocation nvarchar(20) NOT NULL,
+    InPlaceEditingMode bit NOT NULL,
+    PRIMARY KEY (EntityID, UserID))
+GO
+INSERT INTO EntityUserPermissions VALUES (1, 1, 1, 1, 1, 1, 1, 1, 1, 'GRID', 0)
+GO
+CREATE PROCEDURE spGetEntityPermissions @EntityID bigint, @UserListID bigint, @CategoryID bigint = -1 AS
+    SELECT [Read], [Create], [Edit], [Delete], Merge, ObjectViewer, ApplyInPlaceEditing, InPlaceEditingStartLocation, InPlaceEditingMode
+    FROM EntityUserPermissions WHERE EntityID = @EntityID AND UserID = @UserListID
+GO
+
+-- 005 Licensing ---------------------------------------------------------------------------------
+-- The licenses that the older LicensingManager reads with its plain SQL (Licensing5Manager's SQL
+-- is hidden and not served). No LicenseKey is a vendor key: none ships, so no license verifies.
+-- In vwZalleviaLicenseUserAssignments the ID is the license's, as LicensingManager reads it.
+CREATE TABLE ZalleviaLicenses (
+    ID bigint NOT NULL PRIMARY KEY,
+    LicenseType nvarchar(50) NOT NULL,
+    LicenseMode nvarchar(50) NOT NULL,
+    DateGranted datetime NOT NULL,
+    ExpirationDate datetime NULL,
+    CustomerName nvarchar(100) NOT NULL,
+    CustomerKey nvarchar(50) NOT NULL,
+    LicenseNumber nvarchar(50) NOT NULL,
+    LicenseKey nvarchar(max) NOT NULL,
+    IsActive bit NOT NULL DEFAULT 1,
+    IsPublic bit NOT NULL DEFAULT 0)
+GO
+CREATE TABLE ZalleviaLicenseUserAssignments (
+    ID bigint NOT NULL PRIMARY KEY,
+    LicenseID bigint NOT NULL REFERENCES ZalleviaLicenses (ID),
+    LicenseUserID bigint NOT NULL,
+    IsActive bit NOT NULL DEFAULT 1)
+GO
+CREATE TABLE ZalleviaUserProfiles (
+    ID bigint NOT NULL PRIMARY KEY,
+    AdminSystem nvarchar(5) NOT NULL DEFAULT 'FALSE')
+GO
+CREATE VIEW vwZalleviaLicenseData AS
+    SELECT * FROM ZalleviaLicenses
+GO
+CREATE VIEW vwZalleviaLicense AS
+    SELECT l.ID, l.LicenseType, l.ExpirationDate, l.IsActive, l.IsPublic, a.LicenseUserID
+    FROM ZalleviaLicenses l LEFT JOIN ZalleviaLicenseUserAssignments a ON a.LicenseID = l.ID AND a.IsActive = 1
+GO
+CREATE VIEW vwZalleviaLicenseUserAssignments AS
+    SELECT l.*, a.LicenseID, a.LicenseUserID, a.IsActive AS LicenseIsActive
+    FROM ZalleviaLicenseUserAssignments a JOIN ZalleviaLicenses l ON l.ID = a.LicenseID
+GO
+CREATE VIEW vwZalleviaUsers AS
+    SELECT ID, AdminSystem FROM ZalleviaUserProfiles
+GO
+INSERT INTO ZalleviaLicenses (ID, LicenseType, LicenseMode, DateGranted, ExpirationDate, CustomerName, CustomerKey, LicenseNumber, LicenseKey)
+    VALUES (1, 'Client Access', 'Production', '2024-01-01', '2099-12-31', 'Test Customer', 'CUST-1', 'CA-0001', 'no vendor key')
+INSERT INTO ZalleviaLicenses (ID, LicenseType, LicenseMode, DateGranted, ExpirationDate, CustomerName, CustomerKey, LicenseNumber, LicenseKey)
+    VALUES (2, 'Temporary', 'Production', '2024-01-01', '2099-12-31', 'Test Customer', 'CUST-1', 'TMP-0001', 'no vendor key')
+INSERT INTO ZalleviaUserProfiles (ID, AdminSystem) VALUES (601, 'FALSE')
+GO
+
+-- 002 GenericEntity -----------------------------------------------------------------------------
+-- The entity GE Orders of 002's tests (entity 21; the tests hand its metadata to 010's cache):
+-- its table, base view and record procedures, named as that metadata names them, and user 1's
+-- rights on it. Titles are unique.
+CREATE TABLE GEOrders (
+    ID bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Title nvarchar(100) NOT NULL UNIQUE,
+    Qty int NULL)
+GO
+CREATE VIEW vwGEOrders AS
+    SELECT ID, Title, Qty FROM GEOrders
+GO
+CREATE PROCEDURE spGEOrdersCreate @ID bigint OUTPUT, @Title nvarchar(100), @Qty int AS
+BEGIN
+    INSERT INTO GEOrders (Title, Qty) VALUES (@Title, @Qty)
+    SET @ID = SCOPE_IDENTITY()
+END
+GO
+CREATE PROCEDURE spGEOrdersGet @ID bigint AS
+    SELECT ID, Title, Qty FROM vwGEOrders WHERE ID = @ID
+GO
+CREATE PROCEDURE spGEOrdersDelete @ID bigint AS
+    DELETE FROM GEOrders WHERE ID = @ID
+GO
+INSERT INTO EntityUserPermissions VALUES (21, 1, 1, 1, 1, 1, 1, 1, 1, 'GRID', 0)
+GO
