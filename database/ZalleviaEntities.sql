@@ -156,9 +156,10 @@ INSERT INTO ZalleviaUserProfiles (ID, AdminSystem) VALUES (601, 'FALSE')
 GO
 
 -- 002 GenericEntity -----------------------------------------------------------------------------
--- The entity GE Orders of 002's tests (entity 21; the tests hand its metadata to 010's cache):
--- its table, base view and record procedures, named as that metadata names them, and user 1's
--- rights on it. Titles are unique.
+-- The entities of 002's tests, whose metadata the tests hand to 010's cache: GE Orders (21) with
+-- unique titles, its extender GE Order Notes (22), linked through OrderID, and its sub-type GE Order
+-- Lines (23); their tables, base views and the record procedures the metadata names; the sub-types
+-- of each entity; and user 1's rights on all three.
 CREATE TABLE GEOrders (
     ID bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     Title nvarchar(100) NOT NULL UNIQUE,
@@ -173,11 +174,78 @@ BEGIN
     SET @ID = SCOPE_IDENTITY()
 END
 GO
-CREATE PROCEDURE spGEOrdersGet @ID bigint AS
-    SELECT ID, Title, Qty FROM vwGEOrders WHERE ID = @ID
-GO
 CREATE PROCEDURE spGEOrdersDelete @ID bigint AS
     DELETE FROM GEOrders WHERE ID = @ID
 GO
+CREATE TABLE GEOrderNotes (
+    ID bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    OrderID bigint NOT NULL,
+    Note nvarchar(200) NULL)
+GO
+CREATE VIEW vwGEOrderNotes AS
+    SELECT ID, OrderID, Note FROM GEOrderNotes
+GO
+CREATE PROCEDURE spGEOrderNotesCreate @ID bigint OUTPUT, @OrderID bigint, @Note nvarchar(200) AS
+BEGIN
+    INSERT INTO GEOrderNotes (OrderID, Note) VALUES (@OrderID, @Note)
+    SET @ID = SCOPE_IDENTITY()
+END
+GO
+CREATE TABLE GESubTypes (
+    EntityID bigint NOT NULL,
+    Name nvarchar(100) NOT NULL)
+GO
+INSERT INTO GESubTypes (EntityID, Name) VALUES (21, 'GE Order Lines')
 INSERT INTO EntityUserPermissions VALUES (21, 1, 1, 1, 1, 1, 1, 1, 1, 'GRID', 0)
+INSERT INTO EntityUserPermissions VALUES (22, 1, 1, 1, 1, 1, 1, 1, 1, 'GRID', 0)
+INSERT INTO EntityUserPermissions VALUES (23, 1, 1, 1, 1, 1, 1, 1, 1, 'GRID', 0)
+GO
+
+-- 008 GalneTia ------------------------------------------------------------------------------------
+-- What the synchronizer reads with plain SQL: two packages and three objects of the repository
+-- (007's tables above, listed through vwObjectRepositoryObjects and vwObjectPackages); the entities
+-- Sync Repository Objects (a named set of objects) and Sync Repository Object Files (its objects,
+-- IsDownloadable the text 'true' or 'false'), whose base views the synchronizer finds through the
+-- entity metadata; and the related sets of a set. vwSyncRepositoryObjects is also the view whose
+-- presence in the connection's database (the entities database) turns the configured sets on.
+INSERT INTO ObjectPackages (ID, Name) VALUES (801, 'Desktop')
+INSERT INTO ObjectPackages (ID, Name) VALUES (802, 'Bootfiles')
+INSERT INTO ObjectRepositoryObjects (ID, Name, ObjectPackageID, LocalName) VALUES (811, 'Shell', 801, 'Shell.exe')
+INSERT INTO ObjectRepositoryObjects (ID, Name, ObjectPackageID, LocalName) VALUES (812, 'Reports', 801, 'Reports.dll')
+INSERT INTO ObjectRepositoryObjects (ID, Name, ObjectPackageID, LocalName) VALUES (813, 'Loader', 802, 'Loader.dll')
+GO
+CREATE TABLE SyncRepositoryObjects (
+    ID bigint NOT NULL PRIMARY KEY,
+    Name nvarchar(100) NOT NULL UNIQUE)
+GO
+CREATE VIEW vwSyncRepositoryObjects AS
+    SELECT ID, Name FROM SyncRepositoryObjects
+GO
+CREATE TABLE SyncRepositoryObjectFiles (
+    ID bigint NOT NULL PRIMARY KEY,
+    SyncRepositoryObjectID bigint NOT NULL REFERENCES SyncRepositoryObjects (ID),
+    ObjectID int NOT NULL REFERENCES ObjectRepositoryObjects (ID),
+    IsDownloadable nvarchar(5) NOT NULL DEFAULT 'true')
+GO
+CREATE VIEW vwSyncRepositoryObjectFiles AS
+    SELECT ID, SyncRepositoryObjectID, ObjectID, IsDownloadable FROM SyncRepositoryObjectFiles
+GO
+CREATE TABLE SyncRepositoryRelatedSyncs (
+    SyncRepositoryObjectID bigint NOT NULL REFERENCES SyncRepositoryObjects (ID),
+    RelatedSyncID bigint NOT NULL REFERENCES SyncRepositoryObjects (ID),
+    PRIMARY KEY (SyncRepositoryObjectID, RelatedSyncID))
+GO
+-- The set itself and the sets related to it: the synchronizer filters on this list alone.
+CREATE PROCEDURE spGetRelatedSyncListForSyncPackage @SyncId bigint AS
+    SELECT ID AS syncId, Name AS SyncName FROM SyncRepositoryObjects WHERE ID = @SyncId
+    UNION
+    SELECT s.ID, s.Name FROM SyncRepositoryRelatedSyncs r JOIN SyncRepositoryObjects s ON s.ID = r.RelatedSyncID
+    WHERE r.SyncRepositoryObjectID = @SyncId
+GO
+INSERT INTO SyncRepositoryObjects (ID, Name) VALUES (801, 'Desktop Sync')
+INSERT INTO SyncRepositoryObjects (ID, Name) VALUES (802, 'Boot Sync')
+INSERT INTO SyncRepositoryObjectFiles (ID, SyncRepositoryObjectID, ObjectID, IsDownloadable) VALUES (1, 801, 811, 'true')
+INSERT INTO SyncRepositoryObjectFiles (ID, SyncRepositoryObjectID, ObjectID, IsDownloadable) VALUES (2, 801, 812, 'false')
+INSERT INTO SyncRepositoryObjectFiles (ID, SyncRepositoryObjectID, ObjectID, IsDownloadable) VALUES (3, 802, 813, 'true')
+INSERT INTO SyncRepositoryRelatedSyncs (SyncRepositoryObjectID, RelatedSyncID) VALUES (801, 802)
 GO

@@ -20,7 +20,7 @@ Imports Zallevia.Framework.GACUtility
 <Zallevia.Framework.AttributeManagement.Attribute(GetType(BelteRia), "IsObjectDownloadActive", GetType(Boolean), IsReadOnly:=False, DefaultValue:="True")> _
 <Zallevia.Framework.AttributeManagement.Attribute(GetType(BelteRia), "DefaultObjectCachePath", GetType(String), IsReadOnly:=False, DefaultValue:="")> _
 <Zallevia.Framework.AttributeManagement.Attribute(GetType(BelteRia), "ContextID", GetType(Long), IsReadOnly:=False, DefaultValue:="-1")> _
-Public Class BelteRia
+Public Class ZalleviaObjectRepository
     ''' <summary>
     ''' This structure holds information about the objects related to an Zallevia Object
     ''' </summary>
@@ -43,10 +43,15 @@ Public Class BelteRia
         ''' relies on the enum's default value.
         ''' </summary>
         Yes = 0
+        UpToDate = 0
         NoLocalFileNotFound = 1
+        NotFound = 1
         NoFileSizeDifference = 2
+        FileSize = 2
         NoInternalVersionDifference = 3
+        InternalVersion = 3
         NoCacheProblem = 4
+        BadCache = 4
     End Enum
 
     Public Enum ObjectDownloadActiveSetting
@@ -55,6 +60,7 @@ Public Class BelteRia
         ''' </summary>
         NotSet = -1
         Active = 1
+        ActiveOnly = 1
         Inactive = 0
     End Enum
     Public Event RetrievingObjectFromPackage(ByVal PackageID As Long, ByVal ObjectID As Long, ByVal ObjectName As String)
@@ -96,9 +102,9 @@ Public Class BelteRia
     End Sub
 
     Public Sub New(ByVal UserCredentials As UserCredentials, ByVal DefaultObjectCachePath As String, ByVal UserID As Long, ByVal ObjectDownloadActive As ObjectDownloadActiveSetting, ByVal ObjectContextID As Long)
-        DatabaseContext.Credentials(UserCredentials)
+        DatabaseContext.Credentials = UserCredentials
         mvarDataAction = New DataAction(UserCredentials)
-        DatabaseContext.DataExecutor(mvarDataAction)
+        DatabaseContext.DataExecutor = mvarDataAction
         ' Zero or negative means no explicit user, so the ID from the credentials is used.
         If UserID <= 0 Then
             UserID = UserCredentials.ZalleviaUserID
@@ -123,7 +129,7 @@ Public Class BelteRia
 
         ' The chosen cache path is handed to DatabaseContext. The DefaultObjectCachePath
         ' property reads it back from there, not from the field.
-        DatabaseContext.ConnectionString(mDefaultObjectCachePath)
+        DatabaseContext.DefaultObjectCachePath = mDefaultObjectCachePath
 
         If ObjectDownloadActive = ObjectDownloadActiveSetting.NotSet Then
             ' CBool throws InvalidCastException if the configured text is not a Boolean.
@@ -135,7 +141,7 @@ Public Class BelteRia
             mblnObjectDownloadActive = False
         End If
 
-        DatabaseContext.IsEnabled(mblnObjectDownloadActive)
+        DatabaseContext.IsEnabled = mblnObjectDownloadActive
 
         ' mConfigPath is captured once here and used only by ForceRefresh. Every other query
         ' reads DatabaseContext.ConfigPath when it runs.
@@ -161,7 +167,7 @@ Public Class BelteRia
             Return DatabaseContext.ZalleviaPath
         End Get
         Set(ByVal Value As String)
-            DatabaseContext.ExecutablePath(Value)
+            DatabaseContext.ZalleviaPath = Value
         End Set
     End Property
 
@@ -804,7 +810,7 @@ Public Class BelteRia
                 If Not DatabaseContext.FileExists(Filename) Then
                     Return ObjectUpToDateResult.NoLocalFileNotFound
                 End If
-                If DatabaseContext.FileLength(Filename) <> CInt(IIf(.ObjectAccessMethodID = 3, .ActualCount, .Bytes)) Then
+                If DatabaseContext.GetFileSize(Filename) <> CInt(IIf(.ObjectAccessMethodID = 3, .ActualCount, .Bytes)) Then
                     Return ObjectUpToDateResult.NoFileSizeDifference
                 End If
                 ' When every check passes there is no Return, so the function yields its
@@ -964,7 +970,7 @@ Public Class BelteRia
             End If
             ' Config is called before NewRecord, Load or Save in every use of the entity in
             ' this class.
-            e.Config(DatabaseContext.DefaultObjectCachePath, StringDecoder.Decode("ᒸᓋᓓᓎᓌᓝᒻᓎᓙᓘᓜᓒᓝᓘᓛᓢᒸᓋᓓᓎᓌᓝᓜ"))
+            e.Config(DatabaseContext.Credentials, StringDecoder.Decode("ᒸᓋᓓᓎᓌᓝᒻᓎᓙᓘᓜᓒᓝᓘᓛᓢᒸᓋᓓᓎᓌᓝᓜ"))
             e.NewRecord()
             With e
                 If mblnAdminVersion Then .SetAddValue(StringDecoder.Decode("ᓈᓡᒫᓢᓙᓊᓜᓜᒬᓕᓊᓜᓜᒾᓙᓍᓊᓝᓎ"), StringDecoder.Decode("ᒚ"))
@@ -1014,7 +1020,7 @@ Public Class BelteRia
             Throw New BelteRiaException( _
               String.Format(Constants.GetLocalString(StringDecoder.Decode("ᒰᒮᒽᒮᒷᒽᒲᒽᓂᒸᒫᒳᒮᒬᒽᓈᒮᓁᒬᒮᒹᒽᒲᒸᒷᓈᒶᒮᒼᒼᒪᒰᒮ")), CStr(ObjectID)))
         End If
-        oeg.Config(DatabaseContext.DefaultObjectCachePath, StringDecoder.Decode("ᒸᓋᓓᓎᓌᓝᒻᓎᓙᓘᓜᓒᓝᓘᓛᓢᒸᓋᓓᓎᓌᓝᓜ"))
+        oeg.Config(DatabaseContext.Credentials, StringDecoder.Decode("ᒸᓋᓓᓎᓌᓝᒻᓎᓙᓘᓜᓒᓝᓘᓛᓢᒸᓋᓓᓎᓌᓝᓜ"))
         oeg.Load(ObjectID)
         ' A False result from Delete throws, so True is returned only after a successful
         ' delete.
@@ -1154,7 +1160,7 @@ Public Class BelteRia
     Public Function DisplayObjectSelectionDialog(ByRef PackageAndObject As String, ByVal ObjectContextID As Long, ByVal ObjectType As String) As Boolean
 
         Dim Dlg As ObjectFileBrowser
-        Dlg = New ObjectFileBrowser(DatabaseContext.DefaultObjectCachePath, Me)
+        Dlg = New ObjectFileBrowser(DatabaseContext.Credentials, Me)
         Dlg.LoadFolderName(ObjectContextID)
         Dlg.SetObjectType(ObjectType)
         Dlg.ApplySelection(PackageAndObject)
@@ -1431,7 +1437,7 @@ Public Class BelteRia
 
             If CStr(objParam.Value) <> "" Then
                 strSP = CStr(objParam.Value)
-                DatabaseContext.PackageIDs(StringDecoder.Decode("ᒹ") & CStr(PackageID)) = strSP
+                DatabaseContext.PackageProcesses(StringDecoder.Decode("ᒹ") & CStr(PackageID)) = strSP
             Else
                 strSP = ""
             End If
@@ -1492,7 +1498,7 @@ Public Class BelteRia
         Dim strError As String = Nothing
         Try
             Dim oeg As MitaNexBase = ObjectMetadata
-            oeg.Config(DatabaseContext.DefaultObjectCachePath, StringDecoder.Decode("ᒸᓋᓓᓎᓌᓝᒻᓎᓙᓘᓜᓒᓝᓘᓛᓢᒸᓋᓓᓎᓌᓝᓜ"))
+            oeg.Config(DatabaseContext.Credentials, StringDecoder.Decode("ᒸᓋᓓᓎᓌᓝᒻᓎᓙᓘᓜᓒᓝᓘᓛᓢᒸᓋᓓᓎᓌᓝᓜ"))
             oeg.Load(ID)
             If mblnAdminVersion Then
                 oeg.SetAddValue(StringDecoder.Decode("ᓈᓡᒫᓢᓙᓊᓜᓜᒬᓕᓊᓜᓜᒾᓙᓍᓊᓝᓎ"), StringDecoder.Decode("ᒚ"))

@@ -45,7 +45,10 @@ Module DatabaseContext
     Private m_dao As DataAction
 #End Region
 #Region " Properties "
-    Public Property ConnectionString() As String
+    ''' <summary>
+    ''' The folder of the local object cache, set by the repository's constructor.
+    ''' </summary>
+    Public Property DefaultObjectCachePath() As String
         Get
             Return m_sConnectionString
         End Get
@@ -57,7 +60,7 @@ Module DatabaseContext
     ''' <summary>
     ''' Gets or sets the path of the entry assembly
     ''' </summary>
-    Public Property ExecutablePath() As String
+    Public Property ZalleviaPath() As String
         Get
             ' An empty value counts as unset, so assigning "" reverts to the entry assembly
             ' location.
@@ -219,7 +222,84 @@ Module DatabaseContext
             Return Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)
         End Get
     End Property
+
+    ''' <summary>
+    ''' The database that holds the object repository's procedures: the credentials' entities
+    ''' database.
+    ''' </summary>
+    Public ReadOnly Property ConfigPath() As String
+        Get
+            Return m_oUser.EntitiesDatabase
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The folder of temporary downloads. It ends with a separator, since callers append a file
+    ''' name to it directly.
+    ''' </summary>
+    Public ReadOnly Property TemporaryPath() As String
+        Get
+            Return IO.Path.GetTempPath()
+        End Get
+    End Property
+
+    Public ReadOnly Property LocalObjectRepositoryPath() As String
+        Get
+            Return GetPersonalZalleviaFilesLocation
+        End Get
+    End Property
+
+    Public ReadOnly Property GlobalAssemblyCachePath() As String
+        Get
+            Return IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Windows), "assembly")
+        End Get
+    End Property
+
+    Public ReadOnly Property RuntimeEngineNetPath() As String
+        Get
+            Return Runtime.InteropServices.RuntimeEnvironment.GetRuntimeDirectory()
+        End Get
+    End Property
+
+    Public ReadOnly Property CurrentSystemTime() As String
+        Get
+            Return GetTimestamp()
+        End Get
+    End Property
+
+    Public ReadOnly Property CurrentUserID() As Long
+        Get
+            Return m_oUser.ZalleviaUserID
+        End Get
+    End Property
+
+    ' ID caches of the repository, keyed as their callers build the keys
+    Public ReadOnly Property PackageIDs As New Hashtable
+    Public ReadOnly Property ObjectPackageIDs As New Hashtable
+    Public ReadOnly Property AccessMethodIDs As New Hashtable
+    Public ReadOnly Property ObjectTypeIDs As New Hashtable
+    Public ReadOnly Property PackageProcesses As New Hashtable
 #End Region
+
+    ''' <summary>
+    ''' The prefix of the version file's sections for the given user.
+    ''' </summary>
+    Public Function UserPrefix(ByVal UserID As Long) As String
+        Return CStr(UserID) & "_"
+    End Function
+
+    ''' <summary>
+    ''' Writes a request for the object repository service into the temporary folder and returns
+    ''' the service command that carries it out: 128 plus the action, so that ControlService waits
+    ''' until the service has deleted the request. RequestFile gets the request's path. Actions: 1
+    ''' commits a downloaded object (Data1 its local name, Data2 its cache folder), 2 registers a
+    ''' file, 3 records a package version, 6 prepares a blob download. UserID is passed on unchanged.
+    ''' </summary>
+    Public Function CommitChangesToCache(ByVal Action As Integer, ByRef RequestFile As String, ByVal Data1 As String, ByVal Data2 As String, ByVal Data3 As String, ByVal Data4 As String, ByVal Data5 As String, ByRef UserID As Long, ByVal Data6 As String) As Short
+        RequestFile = TemporaryPath & "ObjectRepository-" & Guid.NewGuid().ToString() & ".request"
+        IO.File.WriteAllLines(RequestFile, New String() {CStr(Action), Data1, Data2, Data3, Data4, Data5, CStr(UserID), Data6})
+        Return CShort(128 + Action)
+    End Function
 
     ''' <summary>
     '''  Uses a cache to store associated file Id for record Id

@@ -9,7 +9,7 @@ Module FileBlobStore
     ''' Writes the BLOB of a repository object to a local file
     ''' </summary>
     ''' <returns>Returns the file name, or an empty string if no record was found</returns>
-    Public Function WriteBlobToFile(ByVal ID As Long, ByVal FileName As String) As String
+    Public Function ReadBlobFromDB(ByVal ID As Long, ByVal FileName As String) As String
         Dim fs As IO.FileStream = Nothing
         Dim params As IDataParameter() = New IDataParameter(0) {}
         ' The service request comes before any database read. If it fails this method throws and
@@ -81,7 +81,7 @@ Module FileBlobStore
         Dim sValue4 As String = ""
         Dim lValue As Long = -1
         Dim sValue5 As String = ""
-        iRequest = DatabaseContext.BuildServiceRequest(iCommand, sMachineName, FileName, sValue1, sValue2, sValue3, sValue4, lValue, sValue5)
+        iRequest = DatabaseContext.CommitChangesToCache(iCommand, sMachineName, FileName, sValue1, sValue2, sValue3, sValue4, lValue, sValue5)
         If Not ServiceHelper.ControlService(StringDecoder.Decode("ᒪᓙᓝᓒᓏᓢᒸᓋᓓᓎᓌᓝᒻᓎᓙᓘᓜᓒᓝᓘᓛᓢᒼᓎᓛᓟᓒᓌᓎ"), iRequest, True, sMachineName) Then
             Throw New BelteRiaException(Constants.GetLocalString(StringDecoder.Decode("ᒸᒫᒳᒮᒬᒽᒻᒮᒹᒸᒼᒲᒽᒸᒻᓂᒼᒮᒻᒿᒲᒬᒮᓈᒮᓁᒬᒮᒹᒽᒲᒸᒷᓈᒶᒮᒼᒼᒪᒰᒮ")))
         End If
@@ -89,7 +89,7 @@ Module FileBlobStore
         Return True
     End Function
 
-    Public Function CopyFile(ByRef Source As String, ByRef Destination As String) As Object
+    Public Function ReadBlobFromFile(ByRef Source As String, ByRef Destination As String) As Object
         FileCopy(Source, Destination)
         Return Destination
     End Function
@@ -97,7 +97,7 @@ Module FileBlobStore
     ''' <summary>
     ''' Stores the contents of a local file as the BLOB of a repository object
     ''' </summary>
-    Friend Function UpdateBlobFromFile(ByVal ID As Long, ByVal FileName As String, ByVal bOverwrite As Boolean) As Boolean
+    Friend Function StoreBlob(ByVal ID As Long, ByVal FileName As String, ByVal bOverwrite As Boolean) As Boolean
         Dim bInTransaction As Boolean
         Dim params As IDataParameter() = New IDataParameter(2) {}
         Dim bRet As Boolean

@@ -32,6 +32,8 @@ Friend Class ObjectFileBrowser
     Private mobjDA As IZalleviaDataAction
     Private mstrObjectName As String
     Private mstrBaseDatabase As String
+    ' 0 nothing chosen, 2 a category, 3 a category and a file
+    Private miFormSelectionMode As Integer
 
 #End Region
 
@@ -360,6 +362,59 @@ Friend Class ObjectFileBrowser
 
         End If
 
+    End Sub
+
+    ''' <summary>
+    ''' Lists the categories (packages) of the current folder, or, once a category is open, its
+    ''' files (objects), of the chosen object type if one is set. Tags are a two-character prefix and
+    ''' the ID. The file named by mstrSelectFile is selected.
+    ''' </summary>
+    Private Sub RefreshListView()
+        Dim objParams As New List(Of IDataParameter)
+        Dim strSQL As String
+        If mlRepositoryID > 0 Then
+            strSQL = "SELECT ID, Name FROM " & mstrBaseDatabase & ".dbo.vwObjectRepositoryObjects WHERE ObjectPackageID = @PackageID"
+            objParams.Add(mobjDA.GetDataParameter("@PackageID", SqlDbType.BigInt, mlRepositoryID))
+            If mlServerFileID > 0 Then
+                strSQL &= " AND ObjectTypeID = @ObjectTypeID"
+                objParams.Add(mobjDA.GetDataParameter("@ObjectTypeID", SqlDbType.BigInt, mlServerFileID))
+            End If
+        Else
+            strSQL = "SELECT ID, Name FROM " & mstrBaseDatabase & ".dbo.vwObjectPackages WHERE ContextID = @ContextID"
+            objParams.Add(mobjDA.GetDataParameter("@ContextID", SqlDbType.BigInt, mlCategoryID))
+        End If
+        lvwMain.Items.Clear()
+        For Each row As DataRow In mobjDA.GetDataTableParametrized(strSQL & " ORDER BY Name", CommandType.Text, objParams.ToArray()).Rows
+            Dim lvItem As ListViewItem = lvwMain.Items.Add(row("Name").ToString.Trim, If(mlRepositoryID > 0, 1, 0))
+            lvItem.Tag = If(mlRepositoryID > 0, "O:", "P:") & row("ID").ToString
+            lvItem.Selected = mlRepositoryID > 0 AndAlso String.Compare(lvItem.Text, mstrSelectFile, True) = 0
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' A category opens; a file is chosen and closes the dialog with OK.
+    ''' </summary>
+    Private Sub lvwMain_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs)
+        If lvwMain.SelectedItems.Count = 0 Then
+            Exit Sub
+        End If
+        If mlRepositoryID > 0 Then
+            mstrSelectFile = lvwMain.SelectedItems(0).Text
+            Me.DialogResult = DialogResult.OK
+        Else
+            mstrCategoryName = lvwMain.SelectedItems(0).Text
+            mlRepositoryID = CLng(Mid(CStr(lvwMain.SelectedItems(0).Tag), 3))
+            Me.RefreshListView()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Goes from the files of a category back to the categories of the folder.
+    ''' </summary>
+    Private Sub btnUp_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+        mstrCategoryName = ""
+        mlRepositoryID = -1
+        Me.RefreshListView()
     End Sub
 
     Private Sub lvwMain_ColumnClick(ByVal sender As Object, ByVal e As System.Windows.Forms.ColumnClickEventArgs) Handles lvwMain.ColumnClick

@@ -1,4 +1,5 @@
 Imports System.ServiceProcess
+Imports ServiceController = WindowsHost.ServiceController
 Imports Zallevia.Framework.ExceptionManagement
 Imports Zallevia.Framework.AttributeManagement.Exceptions
 Imports System.IO.File

@@ -15,7 +15,7 @@ Namespace My.Resources
         Friend ReadOnly Property ResourceManager() As Global.System.Resources.ResourceManager
             Get
                 If Object.ReferenceEquals(resourceMan, Nothing) Then
-                    Dim temp As Global.System.Resources.ResourceManager = New Global.System.Resources.ResourceManager(Global.StringDecoder.Decode("ᒪᓙᓝᓒᓏᓢᒗᒯᓛᓊᓖᓎᓠᓘᓛᓔᒗᒸᓋᓓᓎᓌᓝᒻᓎᓙᓘᓜᓒᓝᓘᓛᓢᒗᒻᓎᓜᓘᓞᓛᓌᓎᓜ"), GetType(Resources).Assembly)
+                    Dim temp As Global.System.Resources.ResourceManager = New Global.System.Resources.ResourceManager(Global.Zallevia.Framework.ObjectRepository.StringDecoder.Decode("ᒪᓙᓝᓒᓏᓢᒗᒯᓛᓊᓖᓎᓠᓘᓛᓔᒗᒸᓋᓓᓎᓌᓝᒻᓎᓙᓘᓜᓒᓝᓘᓛᓢᒗᒻᓎᓜᓘᓞᓛᓌᓎᓜ"), GetType(Resources).Assembly)
                     resourceMan = temp
                 End If
                 Return resourceMan
