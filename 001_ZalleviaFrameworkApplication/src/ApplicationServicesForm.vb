@@ -133,11 +133,12 @@ Public Class ApplicationServicesForm
         Dim strSQL As String
         Dim strName As String = ""
         'licensing part
-        Dim m_licensing5Mgr As New Licensing5Manager(moUserInfo)
+        Dim m_licensing5Mgr As Object
         
         Dim previousSelectionCursor As Cursor = Cursor.Current
 
         Try
+            m_licensing5Mgr = InstanceCreator.CreateInstance(LICENSING_ASSEMBLY, LICENSING_MANAGER_CLASS, moUserInfo)
             fxgSelected.AutoResize = True
             fxgSelected.SelectionMode = C1.Win.C1FlexGrid.SelectionModeEnum.ListBox
             'Rows.Count = 1 works not proper
@@ -153,8 +154,8 @@ Public Class ApplicationServicesForm
             Cursor.Current = Cursors.WaitCursor
 
             ' Get a list of services for the application
-            strSQL = mstrDatabaseName & "spAppsCheckBoxListServices '" & Me.ap.UserCredentials.ZalleviaUserID.ToString & "','" & _
-            mlngApplicationID.ToString
+            strSQL = mstrDatabaseName & "..spAppsCheckBoxListServices '" & Me.ap.UserCredentials.ZalleviaUserID.ToString & "','" & _
+            mlngApplicationID.ToString & "'"
 
             dtServicesOfApplication = moDAO.GetDataTable(strSQL, IZalleviaDataAction.DSLCacheSetting.BypassCache)
             Dim nSelectedID As Integer = 0

@@ -145,7 +145,7 @@ Partial Public Class ApplicationsForm
 
 			'Change the mouse pointer
 			Cursor.Current = Cursors.WaitCursor
-			Dim strSQL As String = m_sBaseDatabase + "vwSystemApplicationListings WHERE CultureID=" + m_oApplication.UserCredentials.ZalleviaUserID.ToString()
+			Dim strSQL As String = "SELECT * FROM " + m_sBaseDatabase + "..vwSystemApplicationListings WHERE CultureID=" + m_oApplication.UserCredentials.CultureID.ToString()
 			dtAvailableApplications = m_oDataAction.GetDataTable(strSQL, IZalleviaDataAction.DSLCacheSetting.UseCache)
 
 			Dim iSelectionCount As Integer = 0
@@ -165,7 +165,7 @@ Partial Public Class ApplicationsForm
 						If (Not dtAvailableApplications.Rows(i)("ApplicationID") Is Nothing) AndAlso (Not IsDBNull(dtAvailableApplications.Rows(i)("ApplicationID"))) AndAlso (dtAvailableApplications.Rows(i)("ApplicationID").ToString <> "") Then
 							Dim strApplicationName As String = ""
 							Dim blnRemoveRow As Boolean = False
-							strApplicationName = dtAvailableApplications.Rows(i)("ApplicationID").ToString()
+							strApplicationName = dtAvailableApplications.Rows(i)("ApplicationName").ToString()
 							' A PageBuilder row is kept if either "Portals" or "Management
 							' Studio" appears among the user's applications; every other row
 							' needs an exact name match.

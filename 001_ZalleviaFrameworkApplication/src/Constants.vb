@@ -80,6 +80,37 @@ Public Const ENTITY_PLUG_IN_TYPE_MERGE As String = "ENTITY_PLUG_IN_TYPE_MERGE"
     Public Const GENERIC_FIND_TYPE As String = "Zallevia.Framework.Application.GenericFind" ' Type name for GenericFind
     Public Const FORM_TEMPLATE_HOST_ASSEMBLY As String = "ZalleviaFormTemplateHost" ' Assembly name for ZalleviaFormTemplateHost.dll
     Public Const FORM_TEMPLATE_HOST_TYPE As String = "Zallevia.Framework.WindowsForms.ZalleviaFormTemplateHost" ' Type name for ZalleviaFormTemplateHost
+    Public Const IAPTIFY_OBJECTVIEWER_ASSEMBLY As String = "ZalleviaObjectViewer"
+    Public Const IAPTIFY_OBJECTVIEWER_CLASS As String = "Zallevia.Framework.WindowsForms.ZalleviaObjectViewer"
+    Public Const IAPTIFY_VIEWDIALOG_ASSEMBLY As String = "ZalleviaViewDialog"
+    Public Const IAPTIFY_VIEWDIALOG_CLASS As String = "Zallevia.Framework.WindowsForms.ZalleviaViewDialog"
+    ''' <summary>
+    ''' Text pieces of SQL and names. DOT joins a database and an object of its default schema.
+    ''' </summary>
+    Public Const EMPTY_STRING As String = ""
+    Public Const SPACE As String = " "
+    Public Const PERIOD As String = "."
+    Public Const DOT As String = ".."
+    Public Const COLON As String = ":"
+    Public Const COMMA As String = ","
+    Public Shadows Const EQUALS As String = "="
+    Public Const OPENBRACKET As String = "("
+    Public Const vbNewLine As String = ControlChars.CrLf
+    Public Const SELECT_KEYWORD As String = "SELECT"
+    Public Const FROM_KEYWORD As String = "FROM"
+    Public Const WHERE_KEYWORD As String = "WHERE"
+    Public Const ID_FIELD As String = "ID"
+    Public Const FldRecordID As String = "RecordID"
+    ''' <summary>
+    ''' Entity names.
+    ''' </summary>
+    Public Const ENTITIES_ENTITY_NAME As String = "Entities"
+    Public Const ENTITYDYNAMICVIEWS_ENTITY_NAME As String = "Views"
+    Public Const ENTITYMONITORS_ENTITY_NAME As String = "Entity Monitors"
+    Public Const EntityTopicCodes As String = "Topic Code Links"
+    Public Const EntityCompanyRelations As String = "Entity Company Relations"
+    Public Const EntityOrganizationAccess As String = "Organization Access Links"
+    Public Const EntityCoPromoTypes As String = "CoPromo Types"
 
 
     ''' <summary>

@@ -40,7 +40,7 @@ Public Class CurrencyTypeCache
             ' Credentials come from the application, so every query runs as that user.
             m_dataAction = New DataAction(m_application.UserCredentials)
             ' This prefix is put in front of every procedure and table name below.
-            m_strDBPrefix = m_application.GetEntityBaseDatabase("tbl_CurrencyTypes")
+            m_strDBPrefix = m_application.GetEntityBaseDatabase("tbl_CurrencyTypes") & ".."
             ' add filter for when the data cache is refreshed 
             m_oListener.AddFilter(MessageFilters.m_tblCurrencyTypes)
             m_oListener.AddFilter(MessageFilters.m_vwOrganizations)

@@ -102,10 +102,10 @@ Public Class EntityFieldPermissions
             MyBase.Item(Key) = Value
         End Set
     End Property
-    Public Function Add(ByVal Value As EntityFieldPermission) As Integer
+    Public Overloads Function Add(ByVal Value As EntityFieldPermission) As Integer
         Return MyBase.Add(Value)
     End Function
-    Public Function Add(ByVal Value As EntityFieldPermission, ByVal Key As String) As Integer
+    Public Overloads Function Add(ByVal Value As EntityFieldPermission, ByVal Key As String) As Integer
         Return MyBase.Add(Value, Key)
 
     End Function

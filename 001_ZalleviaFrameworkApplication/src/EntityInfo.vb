@@ -11,6 +11,10 @@ Imports Zallevia.Framework.ObjectRepository
 ''' Wrapper class for Zallevia entities
 ''' </summary>
 Public Class EntityInfo
+    ''' <summary>
+    ''' The entity whose records are the fields of the entities, with their attributes.
+    ''' </summary>
+    Public Const ENTITY_NAME As String = "Entity Fields"
 
 #Region "Member Variables"
     Private mDataAction As DataAction
@@ -320,25 +324,30 @@ Public Class EntityInfo
         ' per entity wrapper and is rebuilt only when the signed-in user ID changes. A user ID of
         ' 0 is also treated as "never computed".
         If mProjGlobalPermsUserID = 0 OrElse mProjGlobalPermsUserID <> mUserCredentials.ZalleviaUserID Then
-            Dim lm As New Licensing5Manager(mUserCredentials)
+            Dim lm As Object = Nothing
+            Try
+                lm = InstanceCreator.CreateInstance(LICENSING_ASSEMBLY, LICENSING_MANAGER_CLASS, mUserCredentials)
+            Catch ex As Exception
+                ExceptionManager.Publish(ex)
+            End Try
             ' License checks run before the database lookup. A Deny set here is never overwritten
             ' below, because each row value is applied only to permissions that are not already
             ' Deny.
-            If lm.IsLicensed(EntityID.ToString + Constants.PERIOD + EntityName + Constants.PERIOD + LOBJ_VIEWER_ACT_FULLNAME) = False Then
+            If lm Is Nothing OrElse lm.IsLicensed(EntityID.ToString + Constants.PERIOD + EntityName + Constants.PERIOD + LOBJ_VIEWER_ACT_FULLNAME) = False Then
                 mProjGlobalPerms.Read = EntityPermissionType.Deny
                 mProjGlobalPerms.ObjectViewer = EntityPermissionType.Deny
             End If
-            If lm.IsLicensed(EntityID.ToString + Constants.PERIOD + EntityName + Constants.PERIOD + LOBJ_CREATE_ACT_FULLNAME) = False Then
+            If lm Is Nothing OrElse lm.IsLicensed(EntityID.ToString + Constants.PERIOD + EntityName + Constants.PERIOD + LOBJ_CREATE_ACT_FULLNAME) = False Then
                 mProjGlobalPerms.Create = EntityPermissionType.Deny
             End If
-            If lm.IsLicensed(EntityID.ToString + Constants.PERIOD + EntityName + Constants.PERIOD + LOBJ_EDIT_ACT_FULLNAME) = False Then
+            If lm Is Nothing OrElse lm.IsLicensed(EntityID.ToString + Constants.PERIOD + EntityName + Constants.PERIOD + LOBJ_EDIT_ACT_FULLNAME) = False Then
                 mProjGlobalPerms.Edit = EntityPermissionType.Deny
                 mProjGlobalPerms.AllowInPlaceEditing = EntityPermissionType.Deny
                 mProjGlobalPerms.Merge = EntityPermissionType.Deny
             End If
             ' Merge is denied if either the edit or the delete action is unlicensed, so it needs
             ' both licenses.
-            If lm.IsLicensed(EntityID.ToString + Constants.PERIOD + EntityName + Constants.PERIOD + LOBJ_DELETE_ACT_NAME) = False Then
+            If lm Is Nothing OrElse lm.IsLicensed(EntityID.ToString + Constants.PERIOD + EntityName + Constants.PERIOD + LOBJ_DELETE_ACT_NAME) = False Then
                 mProjGlobalPerms.Delete = EntityPermissionType.Deny
                 mProjGlobalPerms.Merge = EntityPermissionType.Deny
             End If
@@ -821,7 +830,7 @@ Public Class EntityInfo
                         Throw New ZalleviaEntityPlugInMissingDataException(Me.EntityName, EntityPlugInType.Viewer, TopLevelPlugin.AssemblyName, TopLevelPlugin.ClassName)
                     Else
                         'no plugin defined, so use the template form -- ZalleviaTopLevelViewer
-                        Dim auth As IZalleviaFormTemplateHost = GetFormTemplateHost(mUserCredentials)
+                        Dim auth As IZalleviaFormTemplateHost = FormTemplateHostCache.GetFormTemplateHost(mUserCredentials)
                         If Not parentForm Is Nothing AndAlso parentForm.Modal Then
                             auth.TopLevelEntityShowDialog(strFormName, parentForm)
                         Else
@@ -893,7 +902,7 @@ Public Class EntityInfo
                         Throw New ZalleviaEntityPlugInMissingDataException(Me.EntityName, EntityPlugInType.Viewer, TopLevelPlugin.AssemblyName, TopLevelPlugin.ClassName)
                     Else
                         'no plugin defined, so use the template form -- ZalleviaTopLevelViewer
-                        Dim auth As IZalleviaFormTemplateHost = GetFormTemplateHost(mUserCredentials)
+                        Dim auth As IZalleviaFormTemplateHost = FormTemplateHostCache.GetFormTemplateHost(mUserCredentials)
                         ' The template host is configured with this wrapper's credentials before
                         ' the GE is shown.
                         auth.Config(mUserCredentials)
@@ -987,7 +996,7 @@ Public Class EntityInfo
                         Throw New ZalleviaEntityPlugInMissingDataException(Me.EntityName, EntityPlugInType.Viewer, TopLevelPlugin.AssemblyName, TopLevelPlugin.ClassName)
                     Else
                         'no plugin defined, so use the template form -- ZalleviaTopLevelViewer
-                        Dim auth As IZalleviaFormTemplateHost = GetFormTemplateHost(mUserCredentials)
+                        Dim auth As IZalleviaFormTemplateHost = FormTemplateHostCache.GetFormTemplateHost(mUserCredentials)
                         auth.Config(mUserCredentials)
                         Return auth.TopLevelEntityShowDialog(GE, parentForm)
                     End If
@@ -1063,7 +1072,7 @@ Public Class EntityInfo
                     Throw New ZalleviaEntityPlugInMissingDataException(Me.EntityName, EntityPlugInType.Viewer, TopLevelPlugin.AssemblyName, TopLevelPlugin.ClassName)
                 Else
                     'no plugin defined, so use the template form -- ZalleviaTopLevelViewer
-                    Dim auth As IZalleviaFormTemplateHost = GetFormTemplateHost(mUserCredentials)
+                    Dim auth As IZalleviaFormTemplateHost = FormTemplateHostCache.GetFormTemplateHost(mUserCredentials)
                     auth.Config(mUserCredentials)
                     Return auth.SubTypeEntityShowDialog(CmdString, Caption, subTypeGE, parentForm)
                 End If
@@ -1262,8 +1271,8 @@ Public Class EntityInfo
             If epi.AssemblyName <> EMPTY_STRING OrElse epi.ClassName <> EMPTY_STRING Then
                 Throw New ZalleviaEntityPlugInMissingDataException(Me.EntityName, EntityPlugInType.Find, epi.AssemblyName, epi.ClassName)
             Else
-                assemb = "ZalleviaBasicFind"
-                cls = "Zallevia.Framework.Application.ZalleviaBasicFind"
+                assemb = Constants.GENERIC_FIND_ASSEMBLY
+                cls = Constants.GENERIC_FIND_TYPE
             End If
         Else
             assemb = epi.AssemblyName

@@ -24,7 +24,7 @@ Public Class EntityPlugIns
         Try
             ' EntityID is a Long, so its text is digits only. The view name is qualified with
             ' the user's entities database.
-            sSQL = UserCredentials.EntitiesDatabase & "..vwEntityPlugIns" & _
+            sSQL = "SELECT * FROM " & UserCredentials.EntitiesDatabase & "..vwEntityPlugIns" & _
                     " WHERE EntityID=" & EntityID.ToString
             ' UseCache asks the data layer for a cached table, so repeated construction for
             ' the same entity may return cached rows.

@@ -687,7 +687,7 @@ Public Class EntityPropertiesForm
     ''' the owner.
     ''' </summary>
     Private Sub lnklblService_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnklblService.Click
-        Dim objApp As New ValroVan
+        Dim objApp As New ValroVan(mUCred)
 
         objApp.DisplayEntityRecord("Entities", mlngRecordID, False, Me)
 

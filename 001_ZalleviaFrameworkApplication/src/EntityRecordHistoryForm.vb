@@ -37,7 +37,7 @@ Public Class EntityRecordHistoryForm
         cmdViewData.Text = CultureUtility.GetCultureLocal(ConstantsPart2.ViewDataCultureKey, ConstantsPart2.ViewDataText, mUserCredentials)
         cmdRestore.Text = CultureUtility.GetCultureLocal(ConstantsPart2.RestoreCultureKey, ConstantsPart2.RestoreText, mUserCredentials)
         cmdClose.Text = CultureUtility.GetCultureLocal(ConstantsPart2.CloseCultureKey, ConstantsPart2.CloseText, mUserCredentials)
-        Me.Text = String.Format(CultureUtility.GetCultureLocal(ConstantsPart2.RecordHistoryFormCaptionMessage & ConstantsPart2.MsgSimpleMsgWithMessageParam, "RecordHistoryFormCaptionMessage", mUserCredentials), mEntityDisplayName, mRecordID.ToString, mRecordName)
+        Me.Text = String.Format(CultureUtility.GetCultureLocal("RecordHistoryFormCaptionMessage", ConstantsPart2.RecordHistoryFormCaptionMessage & ConstantsPart2.MsgSimpleMsgWithMessageParam, mUserCredentials), mEntityDisplayName, mRecordID.ToString, mRecordName)
     End Sub
 
     Friend Sub New(ByVal Application As ValroVan, ByVal EntityName As String, ByVal RecordID As Long)
@@ -90,7 +90,7 @@ Public Class EntityRecordHistoryForm
         Else
             mRecordName = "[" & Trim(mRecordName) & "]"
         End If
-        Me.Text = String.Format(CultureUtility.GetCultureLocal(ConstantsPart2.RecordHistoryFormCaptionMessage & ConstantsPart2.MsgSimpleMsgWithMessageParam, "RecordHistoryFormCaptionMessage", mUserCredentials), mEntityDisplayName, mRecordID.ToString, mRecordName)
+        Me.Text = String.Format(CultureUtility.GetCultureLocal("RecordHistoryFormCaptionMessage", ConstantsPart2.RecordHistoryFormCaptionMessage & ConstantsPart2.MsgSimpleMsgWithMessageParam, mUserCredentials), mEntityDisplayName, mRecordID.ToString, mRecordName)
 
         'Need to apply skin after texts have been localized because 
         'derived class overrides and uses translated texts while applying skin. So 
@@ -99,7 +99,7 @@ Public Class EntityRecordHistoryForm
 
         Dim da As New DataAction(mApplication.UserCredentials)
         Dim sql As String
-        sql = mApplication.UserCredentials.EntitiesDatabase & ".spGetEntityRecordHistory"
+        sql = mApplication.UserCredentials.EntitiesDatabase & "..spGetEntityRecordHistory"
         Dim params(1) As System.Data.IDataParameter
         Dim lHasComment As Boolean = False
         'get tag for checking if an entity allows record history restore

@@ -37,7 +37,7 @@ Friend Class FormTemplateHostCache
         End If
 
         SyncLock m_Lock
-            host = CType(Activator.CreateInstance("", "").Unwrap(), IZalleviaFormTemplateHost)
+            host = CType(Activator.CreateInstance(Constants.FORM_TEMPLATE_HOST_ASSEMBLY, Constants.FORM_TEMPLATE_HOST_TYPE).Unwrap(), IZalleviaFormTemplateHost)
             ' Config runs before the host is stored, so a failing Config leaves nothing cached.
             host.Config(UserCredentials)
             m_Hosts.Add(UserCredentials, host)

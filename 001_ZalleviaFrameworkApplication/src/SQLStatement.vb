@@ -362,13 +362,9 @@ Public Class SQLStatement
             strSQL = Split(SQL, ",")
             strFieldsOnly = ""
             For Each strField In strSQL
-                ' Items without a dot are dropped whenever at least one item has one, so
-                ' "t.Name DESC, Age" gives "Name DESC". The input comes back unchanged only
-                ' when no item has a dot. The text after the last dot is kept, so a trailing
-                ' ASC or DESC survives.
-                If strField.IndexOf(".") >= 0 Then
-                    strFieldsOnly &= IIf(strFieldsOnly.Length = 0, "", ",").ToString() & strField.Substring(strField.LastIndexOf(".") + 1)
-                End If
+                ' The text after the last dot is kept, so a trailing ASC or DESC survives, and
+                ' an item without a dot is kept whole: "t.Name DESC, Age" gives "Name DESC, Age".
+                strFieldsOnly &= IIf(strFieldsOnly.Length = 0, "", ",").ToString() & strField.Substring(strField.LastIndexOf(".") + 1)
             Next
 
             If strFieldsOnly.Trim.Length = 0 Then Return SQL

@@ -86,6 +86,11 @@ Public Class ViewInfo
             Return m_oApp
         End Get
     End Property
+    Public ReadOnly Property Application() As ValroVan
+        Get
+            Return m_oApp
+        End Get
+    End Property
     Public Enum ViewAutoRefreshMode
         None
         LocalDataChanges
@@ -194,7 +199,7 @@ Public Class ViewInfo
         Dim strDB As String = m_oApp.GetEntityBaseDatabase(ENTITY_VIEWS)
         Dim strSQL As String
 
-        strSQL = strDB & ENTITY_VIEW_EMAIL_RECIPIENTS & " WHERE " & FIELD_VIEW_EMAIL_RECIPIENTS_VIEW_ID & "=" & m_lViewID
+        strSQL = "SELECT * FROM " & strDB & ".." & ENTITY_VIEW_EMAIL_RECIPIENTS & " WHERE " & FIELD_VIEW_EMAIL_RECIPIENTS_VIEW_ID & "=" & m_lViewID
         dt = m_oDA.GetDataTable(strSQL, IZalleviaDataAction.DSLCacheSetting.BypassCache)
         ' The array gets one slot more than there are rows. The last slot keeps an empty
         ' structure: Address is Nothing and the type is ToRecipient, the enum's zero value.
@@ -535,7 +540,7 @@ Public Class ViewInfo
                 ' sv = New subview here with the FIELD_SUBVIEWS_SUBVIEW_FIELD
                 sv = New SubView(Convert.ToString(dr.Item(FIELD_SUBVIEWS_VIEW)), Convert.ToString(dr.Item(FIELD_SUBVIEWS_VIEW_ENTITY_BASE_VIEW_NAME)), Convert.ToInt64(dr.Item(FIELD_SUBVIEWS_ENTITY_ID)), Convert.ToString(dr.Item(FIELD_SUBVIEWS_ENTITY)), Convert.ToString(dr.Item(FIELD_SUBVIEWS_SUBVIEW_ENTITY_BASE_ENTITY_NAME)), Convert.ToString(dr.Item(FIELD_SUBVIEWS_FOREIGN_KEY_FIELD_NAME)), Convert.ToBoolean(dr.Item(FIELD_SUBVIEWS_ALLOW_EDIT)), Convert.ToBoolean(dr.Item(FIELD_SUBVIEWS_ALLOW_DELETE)), Convert.ToString(dr.Item(FIELD_SUBVIEWS_SUBVIEW_FIELD)))
             End If
-            m_oSubViews.AddSubView(sv)
+            m_oSubViews.Add(sv)
         Next
 
         ' Only the first sort row sets the primary sort; any later rows are ignored.
@@ -831,21 +836,21 @@ Public Class ViewInfo
             ' (1,2)" gives "WHERE a NOT  IN (1,2)".
             If Not strTemp = "" Then
                 strLast9 = UCase(Right(strTemp, 9))
-                If Right(strLast9, 5) = " AND" OrElse Right(strLast9, 5) = "(AND" Then
+                If Right(strLast9, 4) = " AND" OrElse Right(strLast9, 4) = "(AND" Then
                     strTemp = strTemp & " "
                 ElseIf Right(strLast9, 4) = " NOT" OrElse Right(strLast9, 4) = "(NOT" Then
                     strTemp = strTemp & " "
-                ElseIf Right(strLast9, 4) = " LIKE" OrElse Right(strLast9, 4) = "(LIKE" Then
+                ElseIf Right(strLast9, 5) = " LIKE" OrElse Right(strLast9, 5) = "(LIKE" Then
                     strTemp = strTemp & " "
-                ElseIf Right(strLast9, 3) = " IN" OrElse Right(strLast9, 4) = "(IN" Then
+                ElseIf Right(strLast9, 3) = " IN" OrElse Right(strLast9, 3) = "(IN" Then
                     strTemp = strTemp & " "
-                ElseIf Right(strLast9, 6) = " EXISTS" OrElse Right(strLast9, 6) = "(EXISTS" Then
+                ElseIf Right(strLast9, 7) = " EXISTS" OrElse Right(strLast9, 7) = "(EXISTS" Then
                     strTemp = strTemp & " "
-                ElseIf Right(strLast9, 6) = " UNIQUE" OrElse Right(strLast9, 6) = "(UNIQUE" Then
+                ElseIf Right(strLast9, 7) = " UNIQUE" OrElse Right(strLast9, 7) = "(UNIQUE" Then
                     strTemp = strTemp & " "
                 ElseIf Right(strLast9, 6) = " EQUAL" OrElse Right(strLast9, 6) = "(EQUAL" Then
                     strTemp = strTemp & " "
-                ElseIf Right(strLast9, 3) = " ALL" OrElse Right(strLast9, 3) = "(ALL" Then
+                ElseIf Right(strLast9, 4) = " ALL" OrElse Right(strLast9, 4) = "(ALL" Then
                     strTemp = strTemp & " "
                 ElseIf Right(strLast9, 4) = " ANY" OrElse Right(strLast9, 4) = "(ANY" Then
                     strTemp = strTemp & " "
@@ -853,56 +858,56 @@ Public Class ViewInfo
                     strTemp = strTemp & " "
                 ElseIf Right(strLast9, 5) = " JOIN" OrElse Right(strLast9, 5) = "(JOIN" Then
                     strTemp = strTemp & " "
-                ElseIf Right(strLast9, 6) = " LEFT" OrElse Right(strLast9, 6) = "(LEFT" Then
+                ElseIf Right(strLast9, 5) = " LEFT" OrElse Right(strLast9, 5) = "(LEFT" Then
                     strTemp = strTemp & " "
-                ElseIf Right(strLast9, 5) = " RIGHT" OrElse Right(strLast9, 5) = "(RIGHT" Then
+                ElseIf Right(strLast9, 6) = " RIGHT" OrElse Right(strLast9, 6) = "(RIGHT" Then
                     strTemp = strTemp & " "
                 ElseIf Right(strLast9, 6) = " INNER" OrElse Right(strLast9, 6) = "(INNER" Then
                     strTemp = strTemp & " "
-                ElseIf Right(strLast9, 7) = " OUTER" OrElse Right(strLast9, 7) = "(OUTER" Then
+                ElseIf Right(strLast9, 6) = " OUTER" OrElse Right(strLast9, 6) = "(OUTER" Then
                     strTemp = strTemp & " "
                 ElseIf Right(strLast9, 6) = " CROSS" OrElse Right(strLast9, 6) = "(CROSS" Then
                     strTemp = strTemp & " "
-                ElseIf Right(strLast9, 8) = " UNION" OrElse Right(strLast9, 8) = "(UNION" Then
+                ElseIf Right(strLast9, 6) = " UNION" OrElse Right(strLast9, 6) = "(UNION" Then
                     strTemp = strTemp & " "
-                ElseIf Right(strLast9, 4) = " WHEN" OrElse Right(strLast9, 4) = "(WHEN" Then
+                ElseIf Right(strLast9, 5) = " WHEN" OrElse Right(strLast9, 5) = "(WHEN" Then
                     strTemp = strTemp & " "
-                ElseIf Right(strLast9, 9) = " THEN" OrElse Right(strLast9, 9) = "(THEN" Then
+                ElseIf Right(strLast9, 5) = " THEN" OrElse Right(strLast9, 5) = "(THEN" Then
                     strTemp = strTemp & " "
-                ElseIf Right(strLast9, 3) = " ELSE" OrElse Right(strLast9, 3) = "(ELSE" Then
+                ElseIf Right(strLast9, 5) = " ELSE" OrElse Right(strLast9, 5) = "(ELSE" Then
                     strTemp = strTemp & " "
                 ElseIf Right(strLast9, 8) = " (SELECT" OrElse Right(strLast9, 8) = "((SELECT" Then
                     strTemp = strTemp & " "
-                ElseIf Right(strLast9, 9) = " CREATE" Then
+                ElseIf Right(strLast9, 7) = " CREATE" Then
                     strTemp = strTemp & " "
-                ElseIf Right(strLast9, 5) = " PRIMARY" OrElse Right(strLast9, 5) = "(PRIMARY" Then
+                ElseIf Right(strLast9, 8) = " PRIMARY" OrElse Right(strLast9, 8) = "(PRIMARY" Then
                     strTemp = strTemp & " "
                 ElseIf Right(strLast9, 5) = " FROM" Then
                     strTemp = strTemp & " "
-                ElseIf Right(strLast9, 5) = " WHERE" OrElse Right(strLast9, 5) = "(WHERE" Then
+                ElseIf Right(strLast9, 6) = " WHERE" OrElse Right(strLast9, 6) = "(WHERE" Then
                     strTemp = strTemp & " "
-                ElseIf Right(strLast9, 5) = " GROUP" OrElse Right(strLast9, 5) = "(GROUP" Then
+                ElseIf Right(strLast9, 6) = " GROUP" OrElse Right(strLast9, 6) = "(GROUP" Then
                     strTemp = strTemp & " "
-                ElseIf Right(strLast9, 5) = " HAVING" OrElse Right(strLast9, 5) = "(HAVING" Then
+                ElseIf Right(strLast9, 7) = " HAVING" OrElse Right(strLast9, 7) = "(HAVING" Then
                     strTemp = strTemp & " "
                 End If
 
                 strFirst9 = UCase(Left(strSQL, 9))
-                If Left(strFirst9, 5) = "AND (" OrElse Left(strFirst9, 5) = "AND(" Then
+                If Left(strFirst9, 5) = "AND (" OrElse Left(strFirst9, 4) = "AND(" Then
                     strTemp = strTemp & " "
                 ElseIf Left(strFirst9, 4) = "NOT " OrElse Left(strFirst9, 4) = "NOT(" Then
                     strTemp = strTemp & " "
-                ElseIf Left(strFirst9, 4) = "LIKE " OrElse Left(strFirst9, 4) = "LIKE(" Then
+                ElseIf Left(strFirst9, 5) = "LIKE " OrElse Left(strFirst9, 5) = "LIKE(" Then
                     strTemp = strTemp & " "
-                ElseIf Left(strFirst9, 3) = "IN " OrElse Left(strFirst9, 4) = "IN(" Then
+                ElseIf Left(strFirst9, 3) = "IN " OrElse Left(strFirst9, 3) = "IN(" Then
                     strTemp = strTemp & " "
-                ElseIf Left(strFirst9, 6) = "EXISTS " OrElse Left(strFirst9, 6) = "EXISTS(" Then
+                ElseIf Left(strFirst9, 7) = "EXISTS " OrElse Left(strFirst9, 7) = "EXISTS(" Then
                     strTemp = strTemp & " "
-                ElseIf Left(strFirst9, 6) = "UNIQUE " OrElse Left(strFirst9, 6) = "UNIQUE(" Then
+                ElseIf Left(strFirst9, 7) = "UNIQUE " OrElse Left(strFirst9, 7) = "UNIQUE(" Then
                     strTemp = strTemp & " "
                 ElseIf Left(strFirst9, 6) = "EQUAL " OrElse Left(strFirst9, 6) = "EQUAL(" Then
                     strTemp = strTemp & " "
-                ElseIf Left(strFirst9, 3) = "ALL " OrElse Left(strFirst9, 3) = "ALL(" Then
+                ElseIf Left(strFirst9, 4) = "ALL " OrElse Left(strFirst9, 4) = "ALL(" Then
                     strTemp = strTemp & " "
                 ElseIf Left(strFirst9, 4) = "ANY " OrElse Left(strFirst9, 4) = "ANY(" Then
                     strTemp = strTemp & " "
@@ -910,29 +915,29 @@ Public Class ViewInfo
                     strTemp = strTemp & " "
                 ElseIf Left(strFirst9, 5) = "JOIN " OrElse Left(strFirst9, 5) = "JOIN(" Then
                     strTemp = strTemp & " "
-                ElseIf Left(strFirst9, 6) = "LEFT " OrElse Left(strFirst9, 6) = "LEFT(" Then
+                ElseIf Left(strFirst9, 5) = "LEFT " OrElse Left(strFirst9, 5) = "LEFT(" Then
                     strTemp = strTemp & " "
-                ElseIf Left(strFirst9, 5) = "RIGHT " OrElse Left(strFirst9, 5) = "RIGHT(" Then
+                ElseIf Left(strFirst9, 6) = "RIGHT " OrElse Left(strFirst9, 6) = "RIGHT(" Then
                     strTemp = strTemp & " "
                 ElseIf Left(strFirst9, 6) = "INNER " OrElse Left(strFirst9, 6) = "INNER(" Then
                     strTemp = strTemp & " "
-                ElseIf Left(strFirst9, 7) = "OUTER " OrElse Left(strFirst9, 7) = "OUTER(" Then
+                ElseIf Left(strFirst9, 6) = "OUTER " OrElse Left(strFirst9, 6) = "OUTER(" Then
                     strTemp = strTemp & " "
                 ElseIf Left(strFirst9, 6) = "CROSS " OrElse Left(strFirst9, 6) = "CROSS(" Then
                     strTemp = strTemp & " "
-                ElseIf Left(strFirst9, 8) = "UNION " OrElse Left(strFirst9, 8) = "UNION(" Then
+                ElseIf Left(strFirst9, 6) = "UNION " OrElse Left(strFirst9, 6) = "UNION(" Then
                     strTemp = strTemp & " "
-                ElseIf Left(strFirst9, 4) = "WHEN " OrElse Left(strFirst9, 4) = "WHEN(" Then
+                ElseIf Left(strFirst9, 5) = "WHEN " OrElse Left(strFirst9, 5) = "WHEN(" Then
                     strTemp = strTemp & " "
-                ElseIf Left(strFirst9, 9) = "THEN " OrElse Left(strFirst9, 9) = "THEN(" Then
+                ElseIf Left(strFirst9, 5) = "THEN " OrElse Left(strFirst9, 5) = "THEN(" Then
                     strTemp = strTemp & " "
-                ElseIf Left(strFirst9, 3) = "ELSE " OrElse Left(strFirst9, 3) = "ELSE(" Then
+                ElseIf Left(strFirst9, 5) = "ELSE " OrElse Left(strFirst9, 5) = "ELSE(" Then
                     strTemp = strTemp & " "
-                ElseIf Left(strFirst9, 8) = "(SELECT" OrElse Left(strFirst9, 8) = "((SELECT" Then
+                ElseIf Left(strFirst9, 7) = "(SELECT" OrElse Left(strFirst9, 8) = "((SELECT" Then
                     strTemp = strTemp & " "
-                ElseIf Left(strFirst9, 5) = "CREATE " OrElse Left(strFirst9, 5) = "CREATE(" Then
+                ElseIf Left(strFirst9, 7) = "CREATE " OrElse Left(strFirst9, 7) = "CREATE(" Then
                     strTemp = strTemp & " "
-                ElseIf Left(strFirst9, 5) = "PRIMARY " OrElse Left(strFirst9, 5) = "PRIMARY(" Then
+                ElseIf Left(strFirst9, 8) = "PRIMARY " OrElse Left(strFirst9, 8) = "PRIMARY(" Then
                     strTemp = strTemp & " "
                 ElseIf Left(strFirst9, 5) = "FROM " OrElse Left(strFirst9, 5) = "FROM(" Then
                     strTemp = strTemp & " "

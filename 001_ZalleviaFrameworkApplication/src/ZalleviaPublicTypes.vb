@@ -60,6 +60,12 @@ Public Enum EntityPermissionType
     Allow = 1
     Conditional = 2
     Deny = 4
+    ''' <summary>
+    ''' The generic entity's names for a granted permission.
+    ''' </summary>
+    [True] = Allow
+    Read = Allow
+    ptReadOK = Allow
 End Enum
 
 ''' <summary>
@@ -67,7 +73,7 @@ End Enum
 ''' </summary>
 Public Enum EntityPlugInType
     ''' <summary>
-    ''' No member is 0, so an unset PlugInType matches no named kind. Other stays 99 whatever is
+    ''' Only None is 0, so an unset PlugInType is None. Other stays 99 whatever is
     ''' added before it.
     ''' </summary>
     Viewer = 1
@@ -78,6 +84,14 @@ Public Enum EntityPlugInType
     Find = 6
     Merge = 7
     Other = 99
+    ''' <summary>
+    ''' None is the value of a plug-in not yet looked up. A subtype's data class and viewer, and
+    ''' the object verification, are the entity's own data, viewer and verification plug-ins.
+    ''' </summary>
+    None = 0
+    SubTypeData = Entity
+    SubTypeViewer = Viewer
+    VerifyObject = Verification
 End Enum
 
 #End Region 'Enumerations

@@ -8,8 +8,8 @@ Friend Class EntityGroup
     Private mID As Long
     Private mName As String
     ''' <summary>
-    ''' The list is created with the group and handed out directly by Records, so callers add and
-    ''' remove records through it.
+    ''' The list is created with the group and handed out directly by CascadeDeletes, so callers
+    ''' add and remove records through it.
     ''' </summary>
     Private mRecords As New List(Of EntityRecord)
 
@@ -24,13 +24,13 @@ Friend Class EntityGroup
         End Get
     End Property
 
-    Public ReadOnly Property Name() As String
+    Public ReadOnly Property KeyString() As String
         Get
             Return mName
         End Get
     End Property
 
-    Public ReadOnly Property Records() As List(Of EntityRecord)
+    Public ReadOnly Property CascadeDeletes() As List(Of EntityRecord)
         Get
             Return mRecords
         End Get

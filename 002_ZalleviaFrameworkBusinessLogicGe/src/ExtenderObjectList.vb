@@ -19,11 +19,11 @@ Public Class ExtenderObjectList
     ''' reference reach the base members instead. Friend keeps Add, Remove and Clear inside this
     ''' assembly.
     ''' </summary>
-    Friend Overridable Shadows Sub Add(ByVal Instance As ExtenderInstanceBase)
+    Friend Overridable Shadows Sub Add(ByVal Instance As MitaNexBase.ExtenderInstanceBase)
         Me.DoAdd(Instance)
     End Sub
 
-    Friend Overridable Shadows Sub Remove(ByVal Instance As ExtenderInstanceBase)
+    Friend Overridable Shadows Sub Remove(ByVal Instance As MitaNexBase.ExtenderInstanceBase)
         Me.DoRemove(Instance)
     End Sub
 

@@ -89,8 +89,9 @@ Partial Public Class MitaNex
             SetLastUserError("")
             Throw New MitaNexException(LastError)
         End If
-        If String.Compare(PrimaryKey.Field, INTEGRATION_ATTRIBUTE_PRIMARYKEYID, True) = 0 Then
-            ' PrimaryKeyID can be NULL. Return temp ID as output param
+        If String.Compare(PrimaryKey.Field, INTEGRATION_ATTRIBUTE_PRIMARYKEYID, True) = 0 OrElse String.Compare(PrimaryKey.Field, StringDecoder.Decode("ᒲᒭ"), True) = 0 Then
+            ' PrimaryKeyID can be NULL, and the ID key is no field of the record. Return the key as
+            ' output param
             param = CreateParameter(PrimaryKey.ParamName, PrimaryKey.SQLDataType, PrimaryKey.SQLFieldSize, False, Nothing)
             param.Direction = ParameterDirection.Output
             ReDim paramCreate(0)
@@ -379,9 +380,9 @@ Partial Public Class MitaNex
         End If
         Dim fldSQL As String = GenerateFieldSQL(False, "", True)
         If Len(fldSQL) <> 0 Then
-            Return (_entityInfo.BaseDatabase & UpdateSQL & " " & PrimaryKey.ParamName & "=" & CStr(RecordID) & " " & fldSQL)
+            Return (_entityInfo.BaseDatabase & UpdateSQL & " " & PrimaryKey.ParamName & "=" & CStr(RecordID) & ", " & fldSQL)
         Else
-            Return "NoRecordToSave"
+            Return StringDecoder.Decode("ᒷᒸᓈᒾᒹᒭᒪᒽᒮ")
         End If
 
     End Function

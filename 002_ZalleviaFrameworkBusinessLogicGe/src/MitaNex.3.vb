@@ -5,7 +5,7 @@ Imports System.IO
 Imports Zallevia.Framework.DataServices
 Imports Zallevia.Framework.Application
 Imports Zallevia.Framework.ExceptionManagement
-Imports Zallevia.Framework.DataServices.IZalleviaDataAction
+Imports DSLCacheSetting = Zallevia.Framework.DataServices.IZalleviaDataAction.DSLCacheSetting
 Imports Zallevia.Framework.Licensing
 
 Partial Public Class MitaNex
@@ -59,13 +59,13 @@ Partial Public Class MitaNex
                     'stored for it. Use that instead.
                     '''''''''''''''''''''
                     If sb.Length > 0 Then sb.Append(StringDecoder.Decode("ᒕ") & Environment.NewLine)
-                    sb.Append(DF.ParamName & StringDecoder.Decode("ᒦᒩᓡᒲᒭᓡ") & Convert.ToString(ParentGE.GetValue(StringDecoder.Decode("ᓈᓡᒽᒮᒶᒹᒲᒭ"))) & StringDecoder.Decode("ᒪᓙᓝᓒᓏᓢ"))
+                    sb.Append(DF.ParamName & StringDecoder.Decode("ᒦᒩᓡᒲᒭᓡ") & Convert.ToString(ParentGE.GetValue(INTEGRATION_ATTRIBUTE_TEMPRECORDID)) & StringDecoder.Decode("ᒪᓙᓝᓒᓏᓢ"))
 
                 ElseIf SubTypeLevel > 1 AndAlso ParentGE.RecordID <= 0 AndAlso DF.ParentLinkedValue <> "" AndAlso _application.Entity(ParentGE.EntityName).EntityMetaData.Fields(DF.ParentLinkedValue).IsSequence Then
                     '''''''''''
                     ' The field links to something other than the ID field of the parent, and that linked field is a sequence field which is an alternate key for the parent
                     If sb.Length > 0 Then sb.Append(StringDecoder.Decode("ᒕ") & Environment.NewLine)
-                    sb.Append(DF.ParamName & StringDecoder.Decode("ᒦᒩᓡᒼᓎᓚᓞᓎᓗᓌᓎᓡ") & Convert.ToString(ParentGE.GetValue(StringDecoder.Decode("ᓈᓡᒽᒮᒶᒹᒲᒭ"))) & StringDecoder.Decode("ᒪᓙᓝᓒᓏᓢ"))
+                    sb.Append(DF.ParamName & StringDecoder.Decode("ᒦᒩᓡᒼᓎᓚᓞᓎᓗᓌᓎᓡ") & Convert.ToString(ParentGE.GetValue(INTEGRATION_ATTRIBUTE_TEMPRECORDID)) & StringDecoder.Decode("ᒪᓙᓝᓒᓏᓢ"))
                 Else
 
                     '============================================
@@ -323,7 +323,7 @@ Partial Public Class MitaNex
         ' The cache file is named after RecordID inside CacheDirectory. It is used only if
         ' IsCacheVersionCurrent passes. Any read error is published and the load falls through
         ' to the database.
-        If Me.UseCache Then
+        If m_UseCache = 2 Then
             'Look in the custom XML Cache area
             sFile = Me.CacheDirectory & StringDecoder.Decode("ᓅ") & Me.RecordID.ToString & StringDecoder.Decode("ᒗᓐᓎᓗ")
             If System.IO.File.Exists(sFile) Then

@@ -145,7 +145,7 @@ Partial Public Class MitaNex
                             ' This throw lands in the Catch below. Because LastUserError was
                             ' just cleared, the Catch replaces the LastError set above with
                             ' the exception message, unless that message is empty.
-                            Throw New ZalleviaEntityPermissionDeniedException(CultureUtility.GetCultureLocal(StringDecoder.Decode("ᒪᓙᓝᓒᓏᓢᒰᓎᓗᓎᓛᓒᓌᒮᓗᓝᓒᓝᓢᒗᒪᓙᓝᓒᓏᓢᒰᓎᓗᓎᓛᓒᓌᒮᓗᓝᓒᓝᓢᒗᒼᓊᓟᓎᒗᒹᓎᓛᓖᓒᓜᓜᓒᓘᓗᓍᓎᓗᓒᓎᓍᒮᓡᓌᓎᓙᓝᓒᓘᓗ"), StringDecoder.Decode("ᒬᓛᓎᓊᓝᓎ"), _userCredentials), Me.EntityName)
+                            Throw New ZalleviaEntityPermissionDeniedException(Me.EntityName, CultureUtility.GetCultureLocal(StringDecoder.Decode("ᒪᓙᓝᓒᓏᓢᒰᓎᓗᓎᓛᓒᓌᒮᓗᓝᓒᓝᓢᒗᒪᓙᓝᓒᓏᓢᒰᓎᓗᓎᓛᓒᓌᒮᓗᓝᓒᓝᓢᒗᒼᓊᓟᓎᒗᒹᓎᓛᓖᓒᓜᓜᓒᓘᓗᓍᓎᓗᓒᓎᓍᒮᓡᓌᓎᓙᓝᓒᓘᓗ"), StringDecoder.Decode("ᒬᓛᓎᓊᓝᓎ"), _userCredentials))
                         End If
                     End If
 
@@ -158,7 +158,7 @@ Partial Public Class MitaNex
                         ErrorString = GEConstants.PermissionDeniedRecordMessage(CultureUtility.GetCultureLocal(StringDecoder.Decode("ᒪᓙᓝᓒᓏᓢᒰᓎᓗᓎᓛᓒᓌᒮᓗᓝᓒᓝᓢᒗᒪᓙᓝᓒᓏᓢᒰᓎᓗᓎᓛᓒᓌᒮᓗᓝᓒᓝᓢᒗᒼᓊᓟᓎᒗᒹᓎᓛᓖᓒᓜᓜᓒᓘᓗᓍᓎᓗᓒᓎᓍᒻᓎᓌᓘᓛᓍᒮᓡᓌᓎᓙᓝᓒᓘᓗ"), StringDecoder.Decode("ᒬᓛᓎᓊᓝᓎ"), _userCredentials), Me.EntityName) + StringDecoder.Decode("ᑶᑳ") + ErrorString
                         MyBase.SetLastError(GEConstants.PermissionDeniedRecordMessage(StringDecoder.Decode("ᒬᓛᓎᓊᓝᓎ"), Me.EntityName))
                         MyBase.SetLastUserError("")
-                        Throw New ZalleviaEntityPermissionDeniedException(CultureUtility.GetCultureLocal(StringDecoder.Decode("ᒪᓙᓝᓒᓏᓢᒰᓎᓗᓎᓛᓒᓌᒮᓗᓝᓒᓝᓢᒗᒪᓙᓝᓒᓏᓢᒰᓎᓗᓎᓛᓒᓌᒮᓗᓝᓒᓝᓢᒗᒼᓊᓟᓎᒗᒹᓎᓛᓖᓒᓜᓜᓒᓘᓗᓍᓎᓗᓒᓎᓍᒮᓡᓌᓎᓙᓝᓒᓘᓗ"), StringDecoder.Decode("ᒬᓛᓎᓊᓝᓎ"), _userCredentials), Me.EntityName)
+                        Throw New ZalleviaEntityPermissionDeniedException(Me.EntityName, CultureUtility.GetCultureLocal(StringDecoder.Decode("ᒪᓙᓝᓒᓏᓢᒰᓎᓗᓎᓛᓒᓌᒮᓗᓝᓒᓝᓢᒗᒪᓙᓝᓒᓏᓢᒰᓎᓗᓎᓛᓒᓌᒮᓗᓝᓒᓝᓢᒗᒼᓊᓟᓎᒗᒹᓎᓛᓖᓒᓜᓜᓒᓘᓗᓍᓎᓗᓒᓎᓍᒮᓡᓌᓎᓙᓝᓒᓘᓗ"), StringDecoder.Decode("ᒬᓛᓎᓊᓝᓎ"), _userCredentials))
 
 
                     End If
@@ -175,7 +175,7 @@ Partial Public Class MitaNex
                             ErrorString = msg + StringDecoder.Decode("ᑶᑳ") + ErrorString
                             Me.SetLastError(msg)
                             Me.SetLastUserError("")
-                            Throw New ZalleviaEntityPermissionDeniedException(CultureUtility.GetCultureLocal(StringDecoder.Decode("ᒪᓙᓝᓒᓏᓢᒰᓎᓗᓎᓛᓒᓌᒮᓗᓝᓒᓝᓢᒗᒪᓙᓝᓒᓏᓢᒰᓎᓗᓎᓛᓒᓌᒮᓗᓝᓒᓝᓢᒗᒼᓊᓟᓎᒗᒹᓎᓛᓖᓒᓜᓜᓒᓘᓗᓍᓎᓗᓒᓎᓍᒮᓡᓌᓎᓙᓝᓒᓘᓗ"), StringDecoder.Decode("ᒮᓍᓒᓝ"), _userCredentials), Me.EntityName)
+                            Throw New ZalleviaEntityPermissionDeniedException(Me.EntityName, CultureUtility.GetCultureLocal(StringDecoder.Decode("ᒪᓙᓝᓒᓏᓢᒰᓎᓗᓎᓛᓒᓌᒮᓗᓝᓒᓝᓢᒗᒪᓙᓝᓒᓏᓢᒰᓎᓗᓎᓛᓒᓌᒮᓗᓝᓒᓝᓢᒗᒼᓊᓟᓎᒗᒹᓎᓛᓖᓒᓜᓜᓒᓘᓗᓍᓎᓗᓒᓎᓍᒮᓡᓌᓎᓙᓝᓒᓘᓗ"), StringDecoder.Decode("ᒮᓍᓒᓝ"), _userCredentials))
                         End If
                     End If
 
@@ -186,7 +186,7 @@ Partial Public Class MitaNex
                         MyBase.SetLastError(GEConstants.PermissionDeniedRecordMessage(StringDecoder.Decode("ᒮᓍᓒᓝ"), Me.EntityName))
                         MyBase.SetLastUserError("")
 
-                        Throw New ZalleviaEntityPermissionDeniedException(CultureUtility.GetCultureLocal(StringDecoder.Decode("ᒪᓙᓝᓒᓏᓢᒰᓎᓗᓎᓛᓒᓌᒮᓗᓝᓒᓝᓢᒗᒪᓙᓝᓒᓏᓢᒰᓎᓗᓎᓛᓒᓌᒮᓗᓝᓒᓝᓢᒗᒼᓊᓟᓎᒗᒮᓍᓒᓝᒹᓎᓛᓖᓒᓜᓜᓒᓘᓗᓍᓎᓗᓒᓎᓍᒮᓡᓌᓎᓙᓝᓒᓘᓗ"), StringDecoder.Decode("ᒮᓍᓒᓝ"), _userCredentials), Me.EntityName)
+                        Throw New ZalleviaEntityPermissionDeniedException(Me.EntityName, CultureUtility.GetCultureLocal(StringDecoder.Decode("ᒪᓙᓝᓒᓏᓢᒰᓎᓗᓎᓛᓒᓌᒮᓗᓝᓒᓝᓢᒗᒪᓙᓝᓒᓏᓢᒰᓎᓗᓎᓛᓒᓌᒮᓗᓝᓒᓝᓢᒗᒼᓊᓟᓎᒗᒮᓍᓒᓝᒹᓎᓛᓖᓒᓜᓜᓒᓘᓗᓍᓎᓗᓒᓎᓍᒮᓡᓌᓎᓙᓝᓒᓘᓗ"), StringDecoder.Decode("ᒮᓍᓒᓝ"), _userCredentials))
 
 
                     End If
@@ -242,7 +242,7 @@ Partial Public Class MitaNex
                                                 ' throw exception for permission denied error
                                                 MyBase.SetLastError(GEConstants.PermissionDeniedRecordMessage(StringDecoder.Decode("ᒬᓛᓎᓊᓝᓎ"), Me.EntityName))
                                                 MyBase.SetLastUserError("")
-                                                Throw New ZalleviaEntityPermissionDeniedException(CultureUtility.GetCultureLocal(StringDecoder.Decode("ᒪᓙᓝᓒᓏᓢᒰᓎᓗᓎᓛᓒᓌᒮᓗᓝᓒᓝᓢᒗᒪᓙᓝᓒᓏᓢᒰᓎᓗᓎᓛᓒᓌᒮᓗᓝᓒᓝᓢᒗᒼᓊᓟᓎᒗᒻᓎᓌᓘᓛᓍᒲᒭᒹᓎᓛᓖᓒᓜᓜᓒᓘᓗᒭᓎᓗᓒᓎᓍ"), StringDecoder.Decode("ᒬᓛᓎᓊᓝᓎ"), _userCredentials), Me.EntityName)
+                                                Throw New ZalleviaEntityPermissionDeniedException(Me.EntityName, CultureUtility.GetCultureLocal(StringDecoder.Decode("ᒪᓙᓝᓒᓏᓢᒰᓎᓗᓎᓛᓒᓌᒮᓗᓝᓒᓝᓢᒗᒪᓙᓝᓒᓏᓢᒰᓎᓗᓎᓛᓒᓌᒮᓗᓝᓒᓝᓢᒗᒼᓊᓟᓎᒗᒻᓎᓌᓘᓛᓍᒲᒭᒹᓎᓛᓖᓒᓜᓜᓒᓘᓗᒭᓎᓗᓒᓎᓍ"), StringDecoder.Decode("ᒬᓛᓎᓊᓝᓎ"), _userCredentials))
                                             End If
                                         Else
                                             ' Check permission to update entity before processing
@@ -252,7 +252,7 @@ Partial Public Class MitaNex
                                                 ' throw exception for permission denied error
                                                 MyBase.SetLastError(GEConstants.PermissionDeniedRecordMessage(StringDecoder.Decode("ᒮᓍᓒᓝ"), Me.EntityName))
                                                 MyBase.SetLastUserError("")
-                                                Throw New ZalleviaEntityPermissionDeniedException(CultureUtility.GetCultureLocal(StringDecoder.Decode("ᒪᓙᓝᓒᓏᓢᒰᓎᓗᓎᓛᓒᓌᒮᓗᓝᓒᓝᓢᒗᒪᓙᓝᓒᓏᓢᒰᓎᓗᓎᓛᓒᓌᒮᓗᓝᓒᓝᓢᒗᒼᓊᓟᓎᒗᒮᓍᓒᓝᒹᓎᓛᓖᓒᓜᓜᓒᓘᓗ"), StringDecoder.Decode("ᒮᓍᓒᓝ"), _userCredentials), Me.EntityName)
+                                                Throw New ZalleviaEntityPermissionDeniedException(Me.EntityName, CultureUtility.GetCultureLocal(StringDecoder.Decode("ᒪᓙᓝᓒᓏᓢᒰᓎᓗᓎᓛᓒᓌᒮᓗᓝᓒᓝᓢᒗᒪᓙᓝᓒᓏᓢᒰᓎᓗᓎᓛᓒᓌᒮᓗᓝᓒᓝᓢᒗᒼᓊᓟᓎᒗᒮᓍᓒᓝᒹᓎᓛᓖᓒᓜᓜᓒᓘᓗ"), StringDecoder.Decode("ᒮᓍᓒᓝ"), _userCredentials))
                                             End If
                                         End If
                                     Else

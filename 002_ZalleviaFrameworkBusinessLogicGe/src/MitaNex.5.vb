@@ -332,21 +332,21 @@ Partial Public Class MitaNex
     ''' <param name="TransactionID">Transaction to save the embedded objects in.</param>
     ''' <returns>True if success, False otherwise.</returns>
     Public Overrides Function UpdateEmbeddedObjectsNeedingRecordID(ByVal TransactionID As String) As Boolean
-        If EmbeddedObjectsNeedingRecordID IsNot Nothing Then
+        If EmbeddedObjectsNeedingRecordID(False) IsNot Nothing Then
             Dim errorString As String = ""
             Dim ge As MitaNexBase
             Dim waitForOwner As Boolean
             ' Runs backwards because a saved entry is removed with RemoveAt(i). Running
             ' forward would skip the element that moves into the freed index.
-            For i As Integer = EmbeddedObjectsNeedingRecordID.Count - 1 To 0 Step -1
-                ge = EmbeddedObjectsNeedingRecordID(i)
+            For i As Integer = EmbeddedObjectsNeedingRecordID(False).Count - 1 To 0 Step -1
+                ge = EmbeddedObjectsNeedingRecordID(False)(i)
                 Dim ownerRecordID As Long = Me.RecordID
                 waitForOwner = False
                 ' A sub type record without its own record ID yet takes the owner ID from
                 ' another of its fields. The child is not saved and stays in the list for a
                 ' later call.
                 If (Me.SubTypeLevel > 0) AndAlso (ownerRecordID <= 0) Then
-                    ownerRecordID = CInt(GetValue(StringDecoder.Decode("ᓈᓡᒽᓎᓖᓙᒲᒭ")))
+                    ownerRecordID = CInt(GetValue(INTEGRATION_ATTRIBUTE_TEMPRECORDID))
                     waitForOwner = True
                 End If
                 ge.SetAddValue(StringDecoder.Decode("ᒸᓠᓗᓎᓛᒻᓎᓌᓘᓛᓍᒲᒭ"), ownerRecordID)
@@ -358,7 +358,7 @@ Partial Public Class MitaNex
                     End If
                     ' An entry is removed only after its save succeeds. On failure the method
                     ' returns at once, so that entry and all lower indices stay queued.
-                    EmbeddedObjectsNeedingRecordID.RemoveAt(i)
+                    EmbeddedObjectsNeedingRecordID(False).RemoveAt(i)
                 End If
             Next
         End If

@@ -593,7 +593,7 @@ Partial Public Class MitaNex
             If Not xtr Is Nothing Then
 
                 ' check version of the record
-                versionStr = xtr.GetAttribute(RecordAttributes.RecordVersion)
+                versionStr = xtr.GetAttribute(StringDecoder.Decode("ᒿᒮᒻᒼᒲᒸᒷ"))
 
                 ' if this attribute doesn't exist, then
                 ' the XML is from a previous version of Zallevia.  
@@ -638,7 +638,7 @@ Partial Public Class MitaNex
         Dim sPath As String
         Dim sCacheFile As String
 
-        If UseCache Then
+        If m_UseCache = 2 Then
             sPath = Me.CacheDirectory
             Try
                 ' CreateDirectory does nothing if the folder already exists. Any failure while

@@ -439,8 +439,8 @@ Partial Public Class MitaNex
                         Dim nSubTypeAddSequence As Integer
                         ' Every new record must carry a numeric add sequence; without it no row
                         ' can be matched, so the save fails.
-                        If IsNumeric(ge.GetValue(StringDecoder.Decode("ᓈᓡᒽᓎᓖᓙᒲᒭ"))) Then
-                            nSubTypeAddSequence = CInt(ge.GetValue(StringDecoder.Decode("ᓈᓡᒽᓎᓖᓙᒲᒭ")))
+                        If IsNumeric(ge.GetValue(INTEGRATION_ATTRIBUTE_TEMPRECORDID)) Then
+                            nSubTypeAddSequence = CInt(ge.GetValue(INTEGRATION_ATTRIBUTE_TEMPRECORDID))
                         Else
                             Throw New MitaNexException(CultureUtility.GetCultureLocal(StringDecoder.Decode("ᒪᓙᓝᓒᓏᓢᒰᓎᓗᓎᓛᓒᓌᒮᓗᓝᓒᓝᓢᒗᒪᓙᓝᓒᓏᓢᒰᓎᓗᓎᓛᓒᓌᒮᓗᓝᓒᓝᓢᒗᒭᓒᓜᓝᓛᓒᓋᓞᓝᓎᒷᓎᓠᒼᓞᓋᒽᓢᓙᓎᒻᓎᓌᓘᓛᓍᒲᓗᓏᓘᒗᒰᒮᒼᓞᓋᒽᓢᓙᓎᒮᓡᓌᓎᓙᓝᓒᓘᓗ"),
                                 StringDecoder.Decode("ᒷᓎᓠᒉᒼᓞᓋᒖᒽᓢᓙᓎᒉᓛᓎᓌᓘᓛᓍᒉᓍᓘᓎᓜᒉᓗᓘᓝᒉᓑᓊᓟᓎᒉᓊᒉᓗᓞᓖᓎᓛᓒᓌᒉᓟᓊᓕᓞᓎᒉᓒᓗᒉᓝᓑᓎᒉᓏᓒᓎᓕᓍᒉᓈᓡᒽᓎᓖᓙᒲᒭ"),

@@ -497,7 +497,17 @@ Partial Public Class MitaNex
     ''' <summary>ExtenderObjects collection contains references to client side objects that can take action upon events that occur in this object.</summary>
     Public Overrides ReadOnly Property ExtenderObjects() As ExtenderObjectListBase
         Get
-            If _extenderList Is Nothing Then _extenderList = New ExtenderObjectList
+            If _extenderList Is Nothing Then
+                ' One extender instance per extender entity of this entity; each makes its record on
+                ' first use.
+                _extenderList = New ExtenderObjectList
+                Dim extenders As List(Of ExtenderEntityMetaData) = ExtenderEntityMetaDataCache.Instance(UserCredentials).GetExtenderEntities(EntityID)
+                If extenders IsNot Nothing Then
+                    For Each md As ExtenderEntityMetaData In extenders
+                        _extenderList.Add(CreateExtenderInstance(Nothing, Me, md))
+                    Next
+                End If
+            End If
             Return _extenderList
         End Get
     End Property

@@ -440,7 +440,7 @@ Friend Class SearchDialog
     Private Sub BindValueColumn()
 
         Dim ltbloption As DataTable
-        Dim ha As New DataAction
+        Dim ha As New DataAction(m_UserCredentials)
         Dim ls, lfield, lStrDatabase, lstrview As String
         Dim lcboOperator As UltraCombo
         Dim lcboField As UltraCombo

@@ -481,7 +481,7 @@ Public Class XMLParser
         ' skipped below, so they are never written out.
         For Each f In ef
             ' skip system field
-            If f.Name.Substring(0, 2) = StringDecoder.Decode("ᓈᓡ") Then
+            If f.Name.StartsWith(StringDecoder.Decode("ᓈᓡ"), StringComparison.Ordinal) Then
                 Continue For
             End If
 

@@ -51,14 +51,14 @@ Public Class ZalleviaDataFields
 
         ' now remove any fields that exist in this object but not the one we're
         ' cloning from
-        For i = Me.Count - 1 To 0 Step -1
+        For i = Me.Count To 1 Step -1
             ' This pass runs after the add pass, so fields just added are kept; an empty
             ' source leaves this collection empty.
             oField = Me.Item(i)
             ' if the other collection doesn't contain this field, remove it from this object
             If DataFieldsToClone.IndexOf(oField.Name) < 0 Then
-                ' RemoveAt shifts later items down one place, but running from Count - 1 down
-                ' to 0 means those items were already checked, so none is skipped.
+                ' RemoveAt shifts later items down one place, but running from Count down
+                ' to 1 means those items were already checked, so none is skipped.
                 Me.RemoveAt(i)
             End If
         Next

@@ -926,14 +926,14 @@ Partial Public Class ZalleviaSubType
 
                     ' Children with empty BatchSQL add nothing. A positive RecordID means the
                     ' child's SQL is an update, and zero or less means an insert.
-                    If Convert.ToString(SubTypeGE.GetValue("BatchSQL")) <> CStr("") Then
+                    If Convert.ToString(SubTypeGE.GetValue(StringDecoder.Decode("ᓈᓡᒼᒺᒵ"))) <> CStr("") Then
                         ' if the Record ID is a positive number, it was an update operation,
                         ' otherwise it was a new insert.
                         If SubTypeGE.RecordID > 0 Then
-                            sThisStateString.Append(SubTypeGE.GetValue("BatchSQL"))
+                            sThisStateString.Append(SubTypeGE.GetValue(StringDecoder.Decode("ᓈᓡᒼᒺᒵ")))
                             sThisStateString.Append(Environment.NewLine)
                         Else
-                            sNewStateString.Append(SubTypeGE.GetValue("BatchSQL"))
+                            sNewStateString.Append(SubTypeGE.GetValue(StringDecoder.Decode("ᓈᓡᒼᒺᒵ")))
                             sNewStateString.Append(Environment.NewLine)
                         End If
                     End If
@@ -1243,7 +1243,7 @@ Partial Public Class ZalleviaSubType
     ''' the class name from the plug-in.
     ''' </summary>
     Protected Overrides Function CreateSubTypeGE(ByVal ForLoad As Boolean) As MitaNexBase
-        Dim assemblyName As String = CStr("Zallevia.Applications.BusinessLogic")
+        Dim assemblyName As String = CStr("MitaNex")
         Dim className As String = CStr("Zallevia.Framework.BusinessLogic.GenericEntity.ZalleviaGenericSubType")
         If Me.SubTypeDataAssembly <> CStr("") Then
             assemblyName = Me.SubTypeDataAssembly

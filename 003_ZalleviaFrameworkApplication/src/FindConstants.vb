@@ -5,6 +5,18 @@ Public Class FindConstants
     ''' </summary>
     Private Shared mResourceManager As Resources.ResourceManager = New System.Resources.ResourceManager(GetType(FindConstants))
 
+    ''' <summary>Encloses a search term of several words, as in "New York".</summary>
+    Public Const chQuote As Char = """"c
+
+    ''' <summary>
+    ''' The where clause of a search none of whose terms fits the data type of any searched field:
+    ''' it matches no record.
+    ''' </summary>
+    Public Const strNoMatchingResultsError As String = "1=0"
+
+    ''' <summary>The wildcard of the LIKE patterns the search builds.</summary>
+    Public Const strPrimarySearchWildCard As String = "%"
+
     Public Shared Function GenericFindConfigurationMessage(ByVal UserCredentials As Zallevia.Framework.DataServices.UserCredentials, ByVal EntityName As String) As String
         ' The resource text is a format string filled with EntityName, so its braces must stay
         ' valid for String.Format.

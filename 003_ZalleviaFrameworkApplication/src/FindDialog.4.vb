@@ -306,19 +306,19 @@ Partial Friend Class FindDialog
         strSQL = ParseSingleFilter(cboField1, cboOperator1, cboValue1, 1, SearchFilter.FilterTypeInfo.Join)
         strFilter = ParseSingleFilter(cboField2, cboOperator2, cboValue2, 2, SearchFilter.FilterTypeInfo.Join)
         If strFilter <> "" Then
-            strSQL = strFilter & Environment.NewLine
+            strSQL = strSQL & strFilter & Environment.NewLine
         End If
         strFilter = ParseSingleFilter(cboField3, cboOperator3, cboValue3, 3, SearchFilter.FilterTypeInfo.Join)
         If strFilter <> "" Then
-            strSQL = strFilter & Environment.NewLine
+            strSQL = strSQL & strFilter & Environment.NewLine
         End If
         strFilter = ParseSingleFilter(cboField4, cboOperator4, cboValue4, 4, SearchFilter.FilterTypeInfo.Join)
         If strFilter <> "" Then
-            strSQL = strFilter
+            strSQL = strSQL & strFilter
         End If
         strFilter = ParseSingleFilter(cboField5, cboOperator5, cboValue5, 5, SearchFilter.FilterTypeInfo.Join)
         If strFilter <> "" Then
-            strSQL = strFilter
+            strSQL = strSQL & strFilter
         End If
         Return strSQL
     End Function

@@ -163,7 +163,7 @@ Public Class SimpleFindDialog
 
     Private Sub SetEntityListViewCaption()
         Dim strEntity As String
-        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(Global.FindDialog))
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(FindDialog))
 
         strEntity = mAptApp.Entity(mEntityName).DisplayNameWCulture
 
@@ -173,8 +173,8 @@ Public Class SimpleFindDialog
     End Sub
 
     Private Sub EnableSelectButton(ByVal bEnable As Boolean)
-        ' Select stays disabled until a search returns more than one record.
-        Me.btnSelect.Enabled = False
+        ' Select stays disabled until a search returns more than one record, which enables it.
+        Me.btnSelect.Enabled = bEnable
         If bEnable = False Then
         End If
         Me.Text = CultureUtility.GetCultureLocal("MSG_FIND_RESULT_WINDOW_CAPTION", "Find for Results - ", mUserCredentials) & mAptApp.Entity(mEntityName).DisplayNameWCulture
@@ -393,13 +393,13 @@ Public Class SimpleFindDialog
         ElseIf e.KeyCode = Keys.Return Then
             ' KeyPreview is on, so the form sees Enter first; Enter in the search box is left
             ' alone so it can run the search there.
-            If Me.btnSelect.Enabled AndAlso Me.btnSelect.Visible AndAlso simpleSearchCtl.Controls("cboSearchText").Focused = False Then
+            If Me.btnSelect.Enabled AndAlso Me.btnSelect.Visible AndAlso simpleSearchCtl.Controls("txtSearch").Focused = False Then
                 e.Handled = True
                 Me.btnSelect.PerformClick()
             End If
         ElseIf e.KeyCode = Keys.Tab Then
             ' execute search if tab pressed in search text box
-            If simpleSearchCtl.Controls("cboSearchText").Focused = True Then
+            If simpleSearchCtl.Controls("txtSearch").Focused = True Then
                 ' Tab runs a search only for changed text with no search already running,
                 ' which avoids repeating or overlapping searches.
                 If simpleSearchCtl.SearchTextIsDirty = True Then

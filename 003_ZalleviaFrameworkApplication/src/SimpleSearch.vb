@@ -264,7 +264,7 @@ Public Class SimpleSearch
                 If Me.ValidateFilterExists(m_sDisplayName, sSearchWhereClause, sSearchJoinClause) Then
                     Select Case Me.FindMode
                         Case FindMode.Simple
-                            m_strSQL = m_objFind.GetFindSQL(sSearchWhereClause, sSearchJoinClause, Nothing)
+                            m_strSQL = m_objFind.GetFindSQL(sSearchWhereClause, sSearchJoinClause)
                         Case FindMode.Advanced
 
                     End Select
@@ -365,7 +365,7 @@ Public Class SimpleSearch
                             For Each Filter In m_objFind.GetEntityMetaData().FullTextIndexFilters
                                 'Check the display name of the Filter object to see if it is the name that is referenced
                                 If String.Compare(Filter.DisplayName, sXMLFieldData, True) = 0 Then
-                                    strFTIndexedView = Filter.IndexedViewDatabase & "." & Filter.IndexedView
+                                    strFTIndexedView = Filter.IndexedViewDatabase & ".." & Filter.IndexedView
                                     strFTSearchFields = Filter.FullTextIndexSearchFields
                                     strEntityFields = Filter.RelatedEntityFields
                                     Exit For
@@ -513,7 +513,7 @@ Public Class SimpleSearch
                 Dim sarSearchElementsByOrder() As String
                 ReDim sarSearchElementsByOrder(Me.FieldsToSearch.Count - 1)
                 'locate the primary database/view for the entity
-                Dim strPrimaryDatabaseView As String = CType(m_objControl.GetEntityBaseDatabase(EntityName) & "." & m_objControl.GetEntityBaseView(EntityName) & ".", String)
+                Dim strPrimaryDatabaseView As String = CType(m_objControl.GetEntityBaseDatabase(EntityName) & ".." & m_objControl.GetEntityBaseView(EntityName) & ".", String)
 
                 For iSearch As Integer = 0 To UBound(SearchTerms)
                     If SearchTerms(iSearch) IsNot Nothing AndAlso SearchTerms(iSearch).Length > 0 Then
@@ -541,9 +541,6 @@ Public Class SimpleSearch
                                     bHasInvalidDataTypes = True
                                 End If
                             Else
-                                If Not IsNumeric(SearchTerms(iSearch)) Then
-                                    bHasInvalidDataTypes = True
-                                End If
                                 bIsNumericColumn = False
                             End If
                             If Not bHasInvalidDataTypes Then

@@ -17,6 +17,10 @@ Public Enum SearchType
     ''' Show only the Advanced search dialog
     ''' </summary>
     ShowAdvanced
+    Unspecified = UseDefault
+    SimpleSearch = ShowBasic
+    AdvancedSearch = ShowAdvanced
+    Advanced = ShowAdvanced
 End Enum
 ''' <summary>
 ''' NotSpecified is the zero value, so an unset field reads as NotSpecified; it is also what the
@@ -26,6 +30,9 @@ Public Enum ExecuteSearchImmediately
     [NotSpecified]
     [WaitForUser]
     [ExecuteImmediately]
+    Unspecified = NotSpecified
+    [False] = WaitForUser
+    [True] = ExecuteImmediately
 End Enum
 ''' <summary>
 ''' Abstract base class for standard find drop down control
@@ -120,8 +127,7 @@ Public MustInherit Class GenericFindBase
         Return Me.FindByName(NameToFind, DisplayNameResult, HiddenWhereClause, ParentForm, SearchType.UseDefault)
     End Function
     Overridable Function FindByName(ByVal NameToFind As String, ByRef DisplayNameResult As String, ByVal HiddenWhereClause As String, ByVal ParentForm As Form, ByVal SearchType As SearchType) As Long
-        ' Only implement if you want to use one of the FindByName methods - otherwise, leave them to be overridden
-        Return Me.FindByName(NameToFind, DisplayNameResult, HiddenWhereClause, ParentForm, SearchType)
+        Throw New NotImplementedException("The GenericFindBase.FindByName(NameToFind, DisplayNameResult, HiddenWhereClause, ParentForm, SearchType) method is optional, and has not been implemented in a derived class.")
     End Function
 
     ''' <summary>

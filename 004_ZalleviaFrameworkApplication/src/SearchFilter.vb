@@ -31,9 +31,20 @@ Public Class SearchFilterValue
     End Property
 End Class
 Public Class SearchFilter
+    ''' <summary>
+    ''' A filter is on a field or on a full-text index; the other names are the callers' names
+    ''' for the two, including the join (full-text) and where (field) passes of the find dialog.
+    ''' </summary>
     Enum FilterTypeInfo
         Field = 1
         FullTextIndex = 2
+        NonFullText = Field
+        Simple = Field
+        Where = Field
+        FullText = FullTextIndex
+        Expression = FullTextIndex
+        Custom = FullTextIndex
+        Join = FullTextIndex
     End Enum
     Public ReadOnly Property Name() As String
         Get

@@ -17,4 +17,29 @@ Public Enum SearchOperator
     OtherNotEquals = 26
     FullTextContains = 31
     FullTextFreeText = 32
+    ''' <summary>
+    ''' The callers' other names for the same operators; NotSet is no operator. Equals is the
+    ''' text operator "exactly matches", EqualTo the comparison "=".
+    ''' </summary>
+    NotSet = 0
+    BeginsWith = TextBeginsWith
+    StartsWith = TextBeginsWith
+    ExactlyMatches = TextExactlyMatches
+    [Equals] = TextExactlyMatches
+    EndsWith = TextEndsWith
+    Contains = TextContains
+    IsTrue = BooleanIsTrue
+    IsFalse = BooleanIsFalse
+    EqualTo = OtherEquals
+    GreaterThan = OtherGreaterThan
+    Greater_Than = OtherGreaterThan
+    GreaterOrEqual = OtherGreaterThanOrEquals
+    GreaterThanOrEqualTo = OtherGreaterThanOrEquals
+    LessThan = OtherLessThan
+    Less_Than = OtherLessThan
+    Less_Than_Equals = OtherLessThanOrEquals
+    LessThanOrEqualTo = OtherLessThanOrEquals
+    NotEqual = OtherNotEquals
+    NotEqualTo = OtherNotEquals
+    FreeText = FullTextFreeText
 End Enum

@@ -132,6 +132,8 @@ Partial Public NotInheritable Class License5MetaData
     Private moLicenseTable As DataTable
     Private moResourceManager As System.Resources.ResourceManager
     Private mbIsInternalLicense As Boolean
+    ' 1 while the licence is as constructed, 2 once ResetLicense has made it the administrator's.
+    Private mnLicenseState As Integer
 
     Private Shared moInstance As New License5MetaData()
     Private Shared _userPermittedComponents As New Dictionary(Of String, Boolean)

@@ -21,6 +21,8 @@ Partial Public NotInheritable Class LicenseMetaData
     Private m_dtLicenseDetails As DataTable
     Private resources As New Resources.ResourceManager(GetType(LicenseMetaData))
     Private _IsInternalLicense As Boolean = False
+    ' 1 for a licence read from a licence row, 2 for the empty licence of a system administrator.
+    Private m_Version As Integer
 
     ''' <summary>
     ''' constructor for creating a new license instance

@@ -804,6 +804,7 @@ Public Class Licensing5Manager
 
                     Catch ex2 As Exception
                         ex = ex2
+                        bReturn = False
                         Throw ex
                     Finally
                         If bReturn Then

@@ -126,7 +126,7 @@ Public Class LicensingManager
 
         End Select
 
-        If bIncludeTemporary Then
+        If Not bIncludeTemporary Then
             sTempLicense = "AND LicenseType <> 'Temporary'"
         End If
 

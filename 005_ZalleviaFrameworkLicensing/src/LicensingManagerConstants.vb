@@ -15,6 +15,42 @@ Public Class LicensingManagerConstants
   Public Const INTERNAL_IV As String = "INTERNAL_IV"
   Public Const ENABLE_ATTRIBUTE As String = "True"
 
+  ' Columns of the licence rows (vwZalleviaLicenseData, vwZalleviaLicense) that LicenseMetaData reads.
+  Public Const FIELD_LicensesTable_LicensingID As String = "ID"
+  Public Const FIELD_LicensesTable_LicenseType As String = "LicenseType"
+  Public Const FIELD_LicensesTable_LicenseMode As String = "LicenseMode"
+  Public Const FIELD_LicensesTable_LicenseDateGranted As String = "DateGranted"
+  Public Const FIELD_LicensesTable_LicenseDateExpires As String = "ExpirationDate"
+  Public Const FIELD_LicensesTable_CustomerName As String = "CustomerName"
+  Public Const FIELD_LicensesTable_CustomerKey As String = "CustomerKey"
+  Public Const FIELD_LicensesTable_LicenseNumber As String = "LicenseNumber"
+  Public Const FIELD_LicensesTable_LicenseKey As String = "LicenseKey"
+
+  ' LicenseType and LicenseMode texts, upper case: the row's text is compared after ToUpper.
+  Public Const FIELD_type_ApplicationServer As String = "APPLICATION SERVER"
+  Public Const FIELD_type_DatabaseServer As String = "DATABASE SERVER"
+  Public Const FIELD_type_WebServer As String = "WEB SERVER"
+  Public Const FIELD_type_ReplicatedDataBaseServer As String = "REPLICATED DATABASE SERVER"
+  Public Const FIELD_type_ClientAccess As String = "CLIENT ACCESS"
+  Public Const FIELD_type_Temporary As String = "TEMPORARY"
+  Public Const FIELD_mode_Production As String = "PRODUCTION"
+
+  ' Nodes of the decrypted licence key; the child names are compared after ToUpper.
+  Public Const XML_NODE_LicenseMetadata_Signature As String = "Signature"
+  Public Const XML_NODE_LicenseInfo As String = "LicenseInfo"
+  Public Const XML_NODE_LicenseInfo_SoftwareVersion As String = "SOFTWAREVERSION"
+  Public Const XML_NODE_LicenseInfo_LicenseNumber As String = "LICENSENUMBER"
+  Public Const XML_NODE_LicenseInfo_Mode As String = "MODE"
+  Public Const XML_NODE_LicenseInfo_Type As String = "TYPE"
+  Public Const XML_NODE_LicenseInfo_CustomerKey As String = "CUSTOMERKEY"
+  Public Const XML_NODE_LicenseInfo_CustomerName As String = "CUSTOMERNAME"
+  Public Const XML_NODE_LicenseInfo_DateGranted As String = "DATEGRANTED"
+  Public Const XML_NODE_LicenseInfo_DateExpires As String = "DATEEXPIRES"
+  Public Const XML_NODE_LicenseInfo_LicenseString As String = "LICENSESTRING"
+
+  ' Culture of the dates inside a licence key.
+  Public Const ct_en_US As String = "en-US"
+
 
   Public Const LICENSE_MANAGER_INACTIVE_ZALLEVIA_USER_LICENSE_ASSIGNMENT_EXCEPTION_MESSAGE As String = "LICENSE_MANAGER_INACTIVE_ZALLEVIA_USER_LICENSE_ASSIGNMENT_EXCEPTION_MESSAGE"
   Public Const LICENSE_MANAGER_INACTIVE_ZALLEVIA_USER_LICENSE_ASSIGNMENT_EXCEPTION_NUMBER As Integer = 11950

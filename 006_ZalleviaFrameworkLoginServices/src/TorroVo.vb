@@ -21,7 +21,6 @@ Imports Zallevia.Framework.DataServices
 <Attribute(GetType(TorroVo), "SuggestedServer", GetType(String), DefaultValue:="")>
 <Attribute(GetType(TorroVo), "DisplayEntitiesDbInLoginCaption", GetType(Boolean), DefaultValue:="false")>
 <Attribute(GetType(TorroVo), "DisplayServerInLoginCaption", GetType(Boolean), DefaultValue:="true")>
-<Attribute(GetType(TorroVo), "LoginCaption", GetType(String), DefaultValue:="TorroVo")>
 <Attribute(GetType(TorroVo), "ZalleviaUserID", GetType(Integer), DefaultValue:="-1")>
 <Attribute(GetType(TorroVo), "LoginCaption", GetType(String), DefaultValue:="Zallevia")>
 <Attribute(GetType(TorroVo), "Password", GetType(String), DefaultValue:="")>
@@ -518,6 +517,116 @@ Public Class TorroVo
             Return m_sDateFormat
         End Get
     End Property
+
+    ''' <summary>
+    ''' Signs in with the settings above and hands back the signed-in user's credentials. With
+    ''' AllowGUI, LoginDialog asks for the values before each attempt, up to MaxLoginAttempts, and a
+    ''' failed attempt is shown before the next; silently the settings are tried once. The user must
+    ''' be an active user of the users database and, with ValidateUserLicense, hold a valid license.
+    ''' </summary>
+    Public Function Login() As UserCredentials
+        ' Without a server, the last known or master server of the connection settings is used.
+        If Me.Server = "" Then LastKnownServerExists()
+        For nAttempt As Integer = 1 To Me.MaxLoginAttempts
+            If Me.AllowGUI AndAlso Not ShowLoginDialog() Then
+                Throw New LoginException(LoginConstants.LOGIN_CANCELLED_EXCEPTION_NUMBER, LoginConstants.LOGIN_CANCELLED_EXCEPTION_SEVERITY, _
+                    LoginConstants.GetLocalizedString(LoginConstants.LOGIN_CANCELLED_EXCEPTION_MESSAGE))
+            End If
+            Try
+                Return ValidateLogin()
+            Catch ex As Exception When Me.AllowGUI AndAlso nAttempt < Me.MaxLoginAttempts
+                MessageBox.Show(ex.Message, Me.LoginCaption, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            End Try
+        Next
+        Throw LoginConstants.CreateGeneralLoginException(LoginConstants.GetLocalizedString(LoginConstants.PAST_MAXIMUM_ATTEMPTS_EXCEPTION_MESSAGE), Nothing)
+    End Function
+
+    ''' <summary>
+    ''' Shows LoginDialog filled from the settings (a blank one takes its Suggested value) and keeps
+    ''' what was entered. False when the dialog is cancelled.
+    ''' </summary>
+    Private Function ShowLoginDialog() As Boolean
+        Using dlg As New LoginDialog()
+            dlg.Text = Me.LoginCaption
+            If Me.DisplayServerInLoginCaption AndAlso Me.Server <> "" Then dlg.Text &= " - " & Me.Server
+            If Me.DisplayEntitiesDbInLoginCaption AndAlso Me.EntitiesDatabase <> "" Then dlg.Text &= " - " & Me.EntitiesDatabase
+            If Me.BrandingImage <> "Default" AndAlso IO.File.Exists(Me.BrandingImage) Then dlg.Panel1.BackgroundImage = Image.FromFile(Me.BrandingImage)
+            dlg.ServerVisible = True
+            dlg.UsersDatabaseVisible = True
+            dlg.EntitiesDatabaseVisible = True
+            dlg.TrustedVisible = True
+            dlg.ServerName = Suggested(Me.Server, Me.SuggestedServer)
+            dlg.UsersDatabaseName = Suggested(Me.UsersDatabase, Me.SuggestedUsersDatabase)
+            dlg.EntitiesDatabaseName = Suggested(Me.EntitiesDatabase, Me.SuggestedEntitiesDatabase)
+            dlg.TrustedSelected = Me.Trusted OrElse Me.SuggestedTrusted
+            dlg.UserName = Suggested(Me.SQLLogin, Me.SuggestedSQLLogin)
+            dlg.Password(False) = Suggested(Me.Password, Me.SuggestedPassword)
+            If dlg.ShowDialog() <> DialogResult.OK Then Return False
+            Me.Server = dlg.ServerName
+            Me.UsersDatabase = dlg.UsersDatabaseName
+            Me.EntitiesDatabase = dlg.EntitiesDatabaseName
+            Me.Trusted = dlg.TrustedSelected
+            Me.SQLLogin = dlg.UserName
+            Me.Password = dlg.Password(False)
+            Return True
+        End Using
+    End Function
+
+    Private Shared Function Suggested(ByVal Value As String, ByVal Suggestion As String) As String
+        Return If(Value <> "", Value, If(Suggestion, ""))
+    End Function
+
+    ''' <summary>
+    ''' One login attempt with the settings: connects, finds the user in the users database's
+    ''' vwUsers (by the SQL login, or the Windows user name when trusted) and, with
+    ''' ValidateUserLicense, loads and checks the user's licenses.
+    ''' </summary>
+    Private Function ValidateLogin() As UserCredentials
+        Dim sUserName As String = If(Me.Trusted, Environment.UserName, Me.SQLLogin)
+        Dim lstMissing As New ArrayList()
+        If Me.Server = "" Then lstMissing.Add(LoginConstants.GetLocalizedString(LoginConstants.MISSING_SERVER_MESSAGE))
+        If Me.UsersDatabase = "" Then lstMissing.Add(LoginConstants.GetLocalizedString(LoginConstants.MISSING_USERS_DATABASE_MESSAGE))
+        If Me.EntitiesDatabase = "" Then lstMissing.Add(LoginConstants.GetLocalizedString(LoginConstants.MISSING_ENTITIES_DATABASE_MESSAGE))
+        If sUserName = "" Then lstMissing.Add(LoginConstants.GetLocalizedString(LoginConstants.MISSING_USER_MESSAGE))
+        If lstMissing.Count > 0 Then Throw LoginConstants.CreateMissingInformationException(lstMissing)
+
+        Dim dtUser As DataTable
+        Try
+            Dim oData As New DataAction(NewCredentials(Me.ZalleviaUserID))
+            ' The database is a name and goes into the statement; the user is a parameter.
+            dtUser = oData.GetDataTableParametrized("SELECT ID, IsActive FROM [" & Me.UsersDatabase.Replace("]", "]]") & "].dbo.vwUsers WHERE UserID = @UserID", _
+                CommandType.Text, New IDataParameter() {oData.GetDataParameter("@UserID", sUserName)})
+        Catch ex As ZalleviaDataLoginException When ex.ErrorNumber = 4060
+            ' The connection opens on the entities database.
+            Throw LoginConstants.CreateFormattedLoginException(ex.Message, ex)
+        Catch ex As ZalleviaDataLoginException
+            Throw LoginConstants.CreateGeneralLoginException(LoginConstants.GetLocalizedString(LoginConstants.UNABLE_TO_LOGIN_TO_DBSERVER), ex)
+        Catch ex As ZalleviaDataNoServerException
+            Throw LoginConstants.CreateGeneralLoginException(LoginConstants.GetLocalizedString(LoginConstants.UNABLE_TO_CONNECT_TO_DBSERVER), ex)
+        Catch ex As ZalleviaDataException
+            Throw LoginConstants.CreateGeneralLoginException(LoginConstants.GetLocalizedString(LoginConstants.UNABLE_TO_VERIFY_TO_USERDB), ex)
+        End Try
+        If dtUser.Rows.Count = 0 Then Throw New LoginNoUserException(sUserName)
+        Dim nUserID As Long = CLng(dtUser.Rows(0)("ID"))
+        If Not CBool(dtUser.Rows(0)("IsActive")) Then Throw New LoginInActiveZalleviaUserException(sUserName, nUserID)
+
+        Dim oCredentials As UserCredentials = NewCredentials(nUserID)
+        If Me.ValidateUserLicense Then
+            Try
+                Call New Zallevia.Framework.Licensing.Licensing5Manager(oCredentials).GetUserLicenses(nUserID)
+            Catch ex As Exception
+                Throw LoginConstants.CreateGeneralLoginException(LoginConstants.GetLocalizedString(LoginConstants.UNABLE_TO_VALIDATE_LICENSE), ex)
+            End Try
+        End If
+        Return oCredentials
+    End Function
+
+    Private Function NewCredentials(ByVal UserID As Long) As UserCredentials
+        Dim oCredentials As New UserCredentials(Me.Server, Me.UsersDatabase, Me.EntitiesDatabase, Me.Trusted, UserID, Me.SQLLogin, Me.Password, _
+            Me.LicenseParameters, Me.AllowGUI, Me.CultureID, Me.SysAdminUser)
+        oCredentials.Application = Me.Application
+        Return oCredentials
+    End Function
 
     ''' <summary>
     ''' Loads the last server entry from the information theobjects
