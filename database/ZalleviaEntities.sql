@@ -249,3 +249,25 @@ INSERT INTO SyncRepositoryObjectFiles (ID, SyncRepositoryObjectID, ObjectID, IsD
 INSERT INTO SyncRepositoryObjectFiles (ID, SyncRepositoryObjectID, ObjectID, IsDownloadable) VALUES (3, 802, 813, 'true')
 INSERT INTO SyncRepositoryRelatedSyncs (SyncRepositoryObjectID, RelatedSyncID) VALUES (801, 802)
 GO
+
+-- examples ----------------------------------------------------------------------------------------
+-- The countries that examples/ZalleviaExample looks up through 010's CountryMetadataSingleton, which
+-- reads every column of vwCountries (ID is the key; ZalleviaCountryID, ISOCode, CountryName and
+-- TelephoneCode are searched; Country, DefaultCultureID and DefaultCulture are returned).
+CREATE TABLE Countries (
+    ID bigint NOT NULL PRIMARY KEY,
+    ZalleviaCountryID bigint NOT NULL,
+    ISOCode nvarchar(2) NOT NULL,
+    CountryName nvarchar(100) NOT NULL,
+    Country nvarchar(100) NOT NULL,
+    TelephoneCode nvarchar(10) NOT NULL,
+    DefaultCultureID bigint NOT NULL,
+    DefaultCulture nvarchar(20) NOT NULL)
+GO
+CREATE VIEW vwCountries AS
+    SELECT ID, ZalleviaCountryID, ISOCode, CountryName, Country, TelephoneCode, DefaultCultureID, DefaultCulture FROM Countries
+GO
+INSERT INTO Countries VALUES (64, 64, 'NZ', 'New Zealand', 'New Zealand', '64', 1, 'en-NZ')
+INSERT INTO Countries VALUES (33, 33, 'FR', 'France', 'France', '33', 2, 'fr-FR')
+INSERT INTO Countries VALUES (49, 49, 'DE', 'Germany', 'Germany', '49', 3, 'de-DE')
+GO

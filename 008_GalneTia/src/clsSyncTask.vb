@@ -27,3 +27,18 @@ Public Enum ItemType
     Package = 2
     SingleObject = 3
 End Enum
+
+''' <summary>
+''' One entry of the synchronizer's queue: all objects, a package or a single object, named by
+''' Identifier (an ID or a "Package.Object" name; empty for all objects).
+''' </summary>
+Public Class SynchronizationItem
+    Public ReadOnly Property Type As ItemType
+    Public ReadOnly Property Identifier As String
+    Public Property Status As SynchronizationStatus
+
+    Public Sub New(ByVal Type As ItemType, ByVal Identifier As String)
+        Me.Type = Type
+        Me.Identifier = Identifier
+    End Sub
+End Class
