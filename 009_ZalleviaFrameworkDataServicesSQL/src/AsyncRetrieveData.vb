@@ -126,12 +126,8 @@ Public Class AsyncRetrieveData
         End If
 
         Try
-            ' The match is exact and case-sensitive. Once the key is appended it stays in
-            ' _strConnection, and the ConnectionString property returns it from then on.
-            If _strConnection.IndexOf("Asynchronous Processing=true") < 0 Then
-                '*** we need Asynchronous Processing to be true for this to work ***'
-                _strConnection &= ";Asynchronous Processing=true"
-            End If
+            ' BeginExecuteReader needs no "Asynchronous Processing" keyword: .NET 4.5 and later
+            ' ignore it, and Mono's SqlClient refuses the connection string that holds it.
 
             conn = New SqlConnection(_strConnection)
             ' Reset on every call so that LastError and the cancel flags reflect only this query.

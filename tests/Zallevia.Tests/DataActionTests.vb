@@ -93,6 +93,36 @@ Public Class DataActionTests
     End Sub
 
     <Fact>
+    Public Sub BackgroundReaderHandsItsRowsToTheDelegate()
+        Action("DataActionAsync").ExecuteNonQuery("CREATE TABLE Words (W nvarchar(10)); INSERT INTO Words VALUES ('b'), ('a')")
+        Dim background As New SQLDataServices.AsyncRetrieveData(Server.Credentials("DataActionAsync"))
+        Dim seen As New List(Of String)
+        Dim done As New Threading.ManualResetEvent(False)
+        background.BeginGetDataReader("SELECT W FROM Words ORDER BY W", CommandBehavior.CloseConnection,
+            Sub(count As Integer, reader As IDataReader, message As String)
+                Do While reader IsNot Nothing AndAlso reader.Read()
+                    seen.Add(reader.GetString(0))
+                Loop
+                done.Set()
+            End Sub)
+        Assert.True(done.WaitOne(10000))
+        Assert.Equal({"a", "b"}, seen.ToArray())
+        Assert.Equal("", background.LastError)
+
+        ' A failing query hands the delegate no reader and its message, which LastError keeps.
+        Dim failure As String = Nothing
+        done.Reset()
+        background.BeginGetDataReader("SELECT NoSuchColumn FROM Words", CommandBehavior.CloseConnection,
+            Sub(count As Integer, reader As IDataReader, message As String)
+                failure = If(reader Is Nothing, message, "")
+                done.Set()
+            End Sub)
+        Assert.True(done.WaitOne(10000))
+        Assert.Contains("NoSuchColumn", failure)
+        Assert.Equal(failure, background.LastError)
+    End Sub
+
+    <Fact>
     Public Sub BadStatementsRaiseZalleviaDataExceptions()
         Dim data = Action("DataActionErrors")
         Dim missing = Assert.Throws(Of ZalleviaDataException)(Function() data.GetDataTable("SELECT * FROM NoSuchTable"))
