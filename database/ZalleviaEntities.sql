@@ -124,11 +124,15 @@ CREATE TABLE ZalleviaLicenses (
     IsActive bit NOT NULL DEFAULT 1,
     IsPublic bit NOT NULL DEFAULT 0)
 GO
+-- Assignments are made and deactivated by the procedures of database/ZalleviaUsers.sql.
 CREATE TABLE ZalleviaLicenseUserAssignments (
-    ID bigint NOT NULL PRIMARY KEY,
+    ID bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     LicenseID bigint NOT NULL REFERENCES ZalleviaLicenses (ID),
     LicenseUserID bigint NOT NULL,
-    IsActive bit NOT NULL DEFAULT 1)
+    IsActive bit NOT NULL DEFAULT 1,
+    ActivationDate datetime NULL,
+    DeactivationDate datetime NULL,
+    DeactivationReason nvarchar(max) NULL)
 GO
 CREATE TABLE ZalleviaUserProfiles (
     ID bigint NOT NULL PRIMARY KEY,
@@ -270,4 +274,74 @@ GO
 INSERT INTO Countries VALUES (64, 64, 'NZ', 'New Zealand', 'New Zealand', '64', 1, 'en-NZ')
 INSERT INTO Countries VALUES (33, 33, 'FR', 'France', 'France', '33', 2, 'fr-FR')
 INSERT INTO Countries VALUES (49, 49, 'DE', 'Germany', 'Germany', '49', 3, 'de-DE')
+GO
+
+-- 010 BusinessLogic -----------------------------------------------------------------------------
+-- The culture strings that CultureUtility reads through spGetCultureStringMetadata, whose four
+-- result sets MetadataLoader keys and relates: the strings, their locals, each string with its
+-- category, and the categories. The loader keys the third set on the category too, so each
+-- category here holds one string. Culture 1 is the built-in culture, whose text is the base string.
+CREATE TABLE Cultures (
+    ID bigint NOT NULL PRIMARY KEY,
+    Culture nvarchar(20) NOT NULL)
+GO
+CREATE TABLE CultureStringCategories (
+    ID bigint NOT NULL PRIMARY KEY,
+    Name nvarchar(100) NOT NULL)
+GO
+CREATE TABLE CultureStrings (
+    ID bigint NOT NULL PRIMARY KEY,
+    Name nvarchar(150) NOT NULL,
+    BaseString nvarchar(1000) NOT NULL,
+    CategoryID bigint NOT NULL REFERENCES CultureStringCategories (ID),
+    Description nvarchar(255) NOT NULL DEFAULT '')
+GO
+CREATE TABLE CultureStringLocals (
+    ID bigint NOT NULL PRIMARY KEY,
+    CultureStringID bigint NOT NULL REFERENCES CultureStrings (ID),
+    CultureID bigint NOT NULL REFERENCES Cultures (ID),
+    Sequence int NOT NULL DEFAULT 1,
+    LocalString nvarchar(1000) NOT NULL)
+GO
+CREATE PROCEDURE spGetCultureStringMetadata AS
+BEGIN
+    SELECT s.ID AS CultureStringID, s.ID, s.Name, s.BaseString, s.CategoryID, c.Name AS Category, s.Description
+    FROM CultureStrings s JOIN CultureStringCategories c ON c.ID = s.CategoryID
+    SELECT l.CultureStringID, l.CultureID, l.Sequence, u.Culture AS CulturesID_Culture, l.LocalString
+    FROM CultureStringLocals l JOIN Cultures u ON u.ID = l.CultureID
+    SELECT s.ID, c.Name AS Category, s.CategoryID, s.ID AS CultureStringID
+    FROM CultureStrings s JOIN CultureStringCategories c ON c.ID = s.CategoryID
+    SELECT ID, Name FROM CultureStringCategories
+END
+GO
+INSERT INTO Cultures VALUES (1, 'en-NZ')
+INSERT INTO Cultures VALUES (2, 'fr-FR')
+INSERT INTO Cultures VALUES (3, 'de-DE')
+INSERT INTO CultureStringCategories VALUES (1, 'Buttons')
+INSERT INTO CultureStringCategories VALUES (2, 'Menus')
+INSERT INTO CultureStrings (ID, Name, BaseString, CategoryID) VALUES (1, 'Button.Cancel', 'Cancel', 1)
+INSERT INTO CultureStrings (ID, Name, BaseString, CategoryID) VALUES (2, 'Menu.File', 'File', 2)
+INSERT INTO CultureStringLocals (ID, CultureStringID, CultureID, LocalString) VALUES (1, 1, 2, 'Annuler')
+INSERT INTO CultureStringLocals (ID, CultureStringID, CultureID, LocalString) VALUES (2, 1, 3, 'Abbrechen')
+INSERT INTO CultureStringLocals (ID, CultureStringID, CultureID, LocalString) VALUES (3, 2, 2, 'Fichier')
+GO
+-- The entities that extend another, per entities database (ExtenderEntityMetaDataCache): two
+-- extenders of Applications (1), and GE Order Notes (22), which extends GE Orders (21).
+CREATE TABLE ExtenderEntities (
+    ZalleviaEntityID bigint NOT NULL,
+    ZalleviaExtenderEntityID bigint NOT NULL,
+    ZalleviaExtenderEntityName nvarchar(100) NOT NULL,
+    ZalleviaEntityDisplayName nvarchar(100) NOT NULL,
+    ZalleviaEntityDisplayNameCultureStringID bigint NULL,
+    ZalleviaExtenderEntityType int NOT NULL DEFAULT 0,
+    FilterRuleID bigint NULL,
+    ZalleviaExtenderEntityDatabase nvarchar(128) NOT NULL,
+    PRIMARY KEY (ZalleviaEntityID, ZalleviaExtenderEntityID))
+GO
+CREATE VIEW vwExtenderEntityMetadata AS
+    SELECT * FROM ExtenderEntities
+GO
+INSERT INTO ExtenderEntities VALUES (21, 22, 'GE Order Notes', 'Order notes', NULL, 1, NULL, 'ZalleviaEntities')
+INSERT INTO ExtenderEntities VALUES (1, 31, 'Application Owners', 'Owners', NULL, 0, NULL, 'ZalleviaEntities')
+INSERT INTO ExtenderEntities VALUES (1, 32, 'Application Notes', 'Notes', NULL, 1, 5, 'ZalleviaEntities')
 GO

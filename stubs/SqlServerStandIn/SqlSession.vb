@@ -234,7 +234,13 @@ Friend Class SqlSession
             Case "CREATE", "ALTER"
                 Dim k = If(w1 = "OR", 3, 1)
                 Dim kind = If(t.Count > k, t(k).ToUpperInvariant(), "")
-                If kind = "PROC" OrElse kind = "PROCEDURE" Then StoreProcedure(t, k + 1) Else Sql(t, vars, outs)
+                If kind = "PROC" OrElse kind = "PROCEDURE" Then
+                    StoreProcedure(t, k + 1)
+                ElseIf kind = "VIEW" Then
+                    CreateView(t, k + 1, vars, outs)
+                Else
+                    Sql(t, vars, outs)
+                End If
             Case "DROP"
                 If w1 = "PROC" OrElse w1 = "PROCEDURE" Then
                     Dim parts As New List(Of String)
@@ -255,6 +261,7 @@ Friend Class SqlSession
 
     ''' <summary>Runs one statement on SQLite and keeps its rows or its count.</summary>
     Private Function Sql(t As List(Of String), vars As Dictionary(Of String, Object), outs As List(Of Outcome)) As Outcome
+        t = WithViews(t)
         Dim text = TSql.Rewrite(t, AddressOf SchemaOf)
         Dim result As Outcome = Nothing
         Try
@@ -443,9 +450,9 @@ Friend Class SqlSession
 
     ' ---- stored procedures ----
 
-    Private Function ProcedureTable(parts As List(Of String)) As String
+    Private Function ProcedureTable(parts As List(Of String), Optional name As String = "sys_procedures") As String
         Dim schema = If(parts.Count >= 3, SchemaOf(TSql.Unquote(parts(0))), "")
-        Dim table = If(schema = "", "", schema & ".") & "sys_procedures"
+        Dim table = If(schema = "", "", schema & ".") & name
         Exec("CREATE TABLE IF NOT EXISTS " & table & " (name nvarchar(128) PRIMARY KEY COLLATE NOCASE, params ntext, body ntext)")
         Return table
     End Function
@@ -471,6 +478,58 @@ Friend Class SqlSession
             Run(cmd)
         End Using
     End Sub
+
+    ' ---- views that read another database ----
+
+    ''' <summary>CREATE VIEW; one that reads another database, which SQLite cannot keep, goes to sys_views.</summary>
+    Private Sub CreateView(t As List(Of String), at As Integer, vars As Dictionary(Of String, Object), outs As List(Of Outcome))
+        Try
+            Sql(t, vars, outs)
+        Catch ex As StandInError When ex.Message.Contains("cannot reference objects in database")
+            Dim parts As New List(Of String)
+            Dim i = TSql.NameParts(t, at, parts)
+            Do While t(i).ToUpperInvariant() <> "AS"
+                i += 1
+            Loop
+            Using cmd As New SqliteCommand("INSERT INTO " & ProcedureTable(parts, "sys_views") & " (name, body) VALUES (@name, @body)", Conn)
+                cmd.Parameters.AddWithValue("@name", TSql.Unquote(parts(parts.Count - 1)))
+                cmd.Parameters.AddWithValue("@body", TSql.Join(t.Skip(i + 1)))
+                Run(cmd)
+            End Using
+        End Try
+    End Sub
+
+    ''' <summary>The statement with each view of sys_views after FROM or JOIN put in as its query.</summary>
+    Private Function WithViews(t As List(Of String)) As List(Of String)
+        Dim o As New List(Of String)
+        Dim i = 0
+        Do While i < t.Count
+            If i > 0 AndAlso {"FROM", "JOIN"}.Contains(t(i - 1).ToUpperInvariant()) AndAlso TSql.IsName(t(i)) Then
+                Dim parts As New List(Of String)
+                Dim [end] = TSql.NameParts(t, i, parts)
+                Dim schema = If(parts.Count >= 3, SchemaOf(TSql.Unquote(parts(0))), "")
+                Using cmd As New SqliteCommand("SELECT body FROM " & If(schema = "", "main", schema) & ".sys_views WHERE name = @name", Conn)
+                    cmd.Parameters.AddWithValue("@name", TSql.Unquote(parts(parts.Count - 1)))
+                    Dim body As Object = Nothing
+                    Try
+                        body = cmd.ExecuteScalar()
+                    Catch ex As SqliteException
+                        ' no sys_views in that database
+                    End Try
+                    If TypeOf body Is String Then
+                        o.Add("(")
+                        o.AddRange(WithViews(TSql.Tokens(CStr(body))))
+                        o.Add(")")
+                        i = [end]
+                        Continue Do
+                    End If
+                End Using
+            End If
+            o.Add(t(i))
+            i += 1
+        Loop
+        Return o
+    End Function
 
     ''' <summary>Runs a procedure (or sp_executesql) with its arguments; gives back its variables.</summary>
     Public Function CallProcedure(name As String, args As List(Of Arg), outs As List(Of Outcome)) As Dictionary(Of String, Object)

@@ -401,7 +401,7 @@ Friend Module TSql
             Dim kind = Unquote(r(1)).ToLowerInvariant()
             Dim master = If(schema = "", "", schema & ".") & "sqlite_master"
             o.Add("(SELECT rowid AS object_id, name, " & If(kind = "views", "'V'", "'U'") & " AS type FROM " & master &
-                  " WHERE type = '" & If(kind = "views", "view", "table") & "' AND name NOT LIKE 'sqlite%' AND name <> 'sys_procedures')")
+                  " WHERE type = '" & If(kind = "views", "view", "table") & "' AND name NOT LIKE 'sqlite%' AND name NOT IN ('sys_procedures', 'sys_views'))")
             Return o
         End If
         If schema <> "" Then

@@ -1,14 +1,26 @@
 Imports System.Reflection
-Imports System.Runtime.Serialization
 Imports Xunit
 Imports Zallevia.Framework.BusinessLogic
 Imports Zallevia.Framework.DataServices
 
 ''' <summary>
-''' 010's caches are loaded from a SQL Server; here each cache is handed the tables its loader would
-''' have built. Names that 010 keeps hidden go through 010's own StringDecoder.
+''' 010's caches. The culture strings and extender entities are read from the stand-in SQL Server;
+''' the entity metadata (whose procedure is hidden) and the countries are handed the tables their
+''' loaders would have built. Names that 010 keeps hidden go through 010's own StringDecoder.
 ''' </summary>
+<Collection("StandIn")>
 Public Class BusinessLogicTests
+
+    Private ReadOnly Server As StandInFixture
+
+    Public Sub New(ByVal Server As StandInFixture)
+        Me.Server = Server
+    End Sub
+
+    ''' <summary>The stand-in's entities database, in a culture.</summary>
+    Private Function OnStandIn(ByVal CultureID As Long) As UserCredentials
+        Return New UserCredentials("127.0.0.1," & Server.Port, "ZalleviaUsers", "ZalleviaEntities", False, 1, StandInFixture.Login, StandInFixture.Password, Nothing, False, CultureID, False)
+    End Function
 
     ' Nothing listens on port 1, so any database read fails within a second.
     Private Shared Function Credentials(ByVal CultureID As Long) As UserCredentials
@@ -78,25 +90,17 @@ Public Class BusinessLogicTests
     End Sub
 
     <Fact>
-    Public Sub CultureStringsFallBackToTheBaseString()
-        Dim ds As New ZalleviaDataSet()
-        Dim strings As DataTable = Columns(Columns(ds.Tables.Add(), GetType(Long), "ID", "CultureStringID"), GetType(String), "Name", "BaseString")
-        Dim locals As DataTable = Columns(Columns(ds.Tables.Add(), GetType(Long), "CultureStringID", "CultureID"), GetType(String), "LocalString")
-        strings.PrimaryKey = New DataColumn() {strings.Columns("CultureStringID")}
-        ds.Relations.Add("CultureStringsMetaData_Locals", strings.Columns("CultureStringID"), locals.Columns("CultureStringID"))
-        strings.Rows.Add(5L, 5L, "Greeting.Hello", "Hello")
-        strings.Rows.Add(6L, 6L, "Button.Close", "Close")
-        locals.Rows.Add(5L, 2L, "Bonjour")
-        Inject(CultureStringMetadataSingleton.Instance, "m_tblMetadata", ds, "m_reloading", True,
-               "m_tmpdvMetaData", New DataView(strings, "", "Name", DataViewRowState.CurrentRows))
-        Dim french As UserCredentials = Credentials(2), german As UserCredentials = Credentials(3)
+    Public Sub CultureStringsAreReadFromTheEntitiesDatabaseAndFallBackToTheBaseString()
+        Dim french As UserCredentials = OnStandIn(2), german As UserCredentials = OnStandIn(3)
+        ' The next look-up loads spGetCultureStringMetadata of database/ZalleviaEntities.sql.
+        Assert.NotNull(CultureStringMetadataSingleton.Instance(True))
 
-        Assert.Equal("Bonjour", CultureUtility.GetCultureLocal("Greeting.Hello", "Hello", french))
-        Assert.Equal("Hello", CultureUtility.GetCultureLocal("greeting.hello", "Hi there", german))
+        Assert.Equal("Annuler", CultureUtility.GetCultureLocal("Cancel", 2, french))
+        Assert.Equal("Annuler", CultureUtility.GetCultureLocal("Button.Cancel", "Cancel", french))
+        Assert.Equal("File", CultureUtility.GetCultureLocal("menu.file", "Any text", german))
         Assert.Equal("Not stored", CultureUtility.GetCultureLocal("No.Such.String", "Not stored", french))
-        Assert.Equal("Bonjour", CultureUtility.GetCultureLocal(5, "", french))
-        Assert.Equal("Close", CultureUtility.GetCultureLocal(6, "", french))
-        Assert.Equal("Close", CultureUtility.GetDisplayNameWithCulture(6, 2, "Close button", french))
+        Assert.Equal("Abbrechen", CultureUtility.GetCultureLocal(1, "", german))
+        Assert.Equal("File", CultureUtility.GetDisplayNameWithCulture(2, 3, "File menu", german))
         ' An ID that is neither cached nor readable from the database keeps the display name.
         Assert.Equal("Shown name", CultureUtility.GetDisplayNameWithCulture(99, 2, "Shown name", french))
     End Sub
@@ -119,14 +123,9 @@ Public Class BusinessLogicTests
 
     <Fact>
     Public Sub EveryExtenderEntityOfAnEntityIsReturned()
-        Dim extenders As DataTable = Columns(New DataTable(), GetType(Long), "ZalleviaEntityID", "ZalleviaExtenderEntityID")
-        extenders.Rows.Add(7L, 100L)
-        extenders.Rows.Add(7L, 101L)
-        extenders.Rows.Add(8L, 102L)
-        Dim cache As ExtenderEntityMetaDataCache = CType(FormatterServices.GetUninitializedObject(GetType(ExtenderEntityMetaDataCache)), ExtenderEntityMetaDataCache)
-        Inject(cache, "m_da", New DataAction(Credentials(1)), "m_dtExtenderEntityMetadata", extenders, "sm_objInstance", cache)
+        Dim cache As ExtenderEntityMetaDataCache = ExtenderEntityMetaDataCache.Instance(OnStandIn(1), True)
 
-        Assert.Equal(New Long() {100L, 101L}, cache.GetExtenderEntities(7).Select(Function(e) e.ExtenderEntityID).ToArray())
+        Assert.Equal(New Long() {31L, 32L}, cache.GetExtenderEntities(1).Select(Function(e) e.ExtenderEntityID).ToArray())
         Assert.Empty(cache.GetExtenderEntities(9))
     End Sub
 End Class

@@ -1,5 +1,4 @@
 Imports System.Reflection
-Imports System.Runtime.Serialization
 Imports Xunit
 Imports Zallevia.Framework.Application
 Imports Zallevia.Framework.BusinessLogic
@@ -80,15 +79,8 @@ Public Class GenericEntityTests
         Inject(MetadataSingleton.Instance, "m_tblMetadata", ds, "m_reloading", True)
         mApp = New ZalleviaApplication(StandIn.Credentials("ZalleviaEntities"))
 
-        ' GE Order Notes extends GE Orders, with no filter rule.
-        Dim extenders As New DataTable()
-        extenders.Columns.Add("ZalleviaEntityID", GetType(Long))
-        extenders.Columns.Add("ZalleviaExtenderEntityID", GetType(Long))
-        extenders.Columns.Add("FilterRuleID", GetType(Long))
-        extenders.Columns.Add("ZalleviaExtenderEntityName", GetType(String))
-        extenders.Rows.Add(21L, 22L, DBNull.Value, Notes)
-        Dim cache As Object = FormatterServices.GetUninitializedObject(GetType(ExtenderEntityMetaDataCache))
-        Inject(cache, "m_da", New DataAction(mApp.UserCredentials), "m_dtExtenderEntityMetadata", extenders, "sm_objInstance", cache)
+        ' GE Order Notes extends GE Orders, with no filter rule (the seed's vwExtenderEntityMetadata).
+        Assert.NotNull(ExtenderEntityMetaDataCache.Instance(mApp.UserCredentials, True).Table)
 
         ' MitaNex reads the sub-types of an entity from a procedure it names in hidden text; it is
         ' made here under that name, over the table GESubTypes.

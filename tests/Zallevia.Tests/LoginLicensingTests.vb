@@ -184,5 +184,13 @@ Public Class LoginLicensingTests
         Assert.Equal(1L, manager.GetAvailableLicenseCount(LicenseType.ClientAccess, False))
 
         Assert.Throws(Of LicensingManagerNoUserLicenseException)(Function() manager.GetLicenseByUser(601))
+
+        ' The first open licence goes to user 601 through the users database; deactivated, it is his no more.
+        Assert.Equal(1L, manager.AssignUserLicense(601).ID)
+        Assert.Equal("CA-0001", manager.GetLicenseByUser(601).LicenseNumber)
+        Assert.Equal(0L, manager.GetAvailableLicenseCount(LicenseType.ClientAccess, False))
+        Assert.True(manager.DeactivateUserLicense(601))
+        Assert.Throws(Of LicensingManagerNoUserLicenseException)(Function() manager.GetLicenseByUser(601))
+        Assert.Equal(1L, manager.GetAvailableLicenseCount(LicenseType.ClientAccess, False))
     End Sub
 End Class
