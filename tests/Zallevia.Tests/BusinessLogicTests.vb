@@ -17,11 +17,6 @@ Public Class BusinessLogicTests
         Me.Server = Server
     End Sub
 
-    ''' <summary>The stand-in's entities database, in a culture.</summary>
-    Private Function OnStandIn(ByVal CultureID As Long) As UserCredentials
-        Return New UserCredentials("127.0.0.1," & Server.Port, "ZalleviaUsers", "ZalleviaEntities", False, 1, StandInFixture.Login, StandInFixture.Password, Nothing, False, CultureID, False)
-    End Function
-
     ' Nothing listens on port 1, so any database read fails within a second.
     Private Shared Function Credentials(ByVal CultureID As Long) As UserCredentials
         Dim cred As New UserCredentials("127.0.0.1,1", "Users", "Entities", False, 7, "zallevia", "secret", Nothing, False, CultureID, False)
@@ -91,7 +86,7 @@ Public Class BusinessLogicTests
 
     <Fact>
     Public Sub CultureStringsAreReadFromTheEntitiesDatabaseAndFallBackToTheBaseString()
-        Dim french As UserCredentials = OnStandIn(2), german As UserCredentials = OnStandIn(3)
+        Dim french As UserCredentials = Server.Credentials("ZalleviaEntities", 2), german As UserCredentials = Server.Credentials("ZalleviaEntities", 3)
         ' The next look-up loads spGetCultureStringMetadata of database/ZalleviaEntities.sql.
         Assert.NotNull(CultureStringMetadataSingleton.Instance(True))
 
@@ -123,7 +118,7 @@ Public Class BusinessLogicTests
 
     <Fact>
     Public Sub EveryExtenderEntityOfAnEntityIsReturned()
-        Dim cache As ExtenderEntityMetaDataCache = ExtenderEntityMetaDataCache.Instance(OnStandIn(1), True)
+        Dim cache As ExtenderEntityMetaDataCache = ExtenderEntityMetaDataCache.Instance(Server.Credentials("ZalleviaEntities"), True)
 
         Assert.Equal(New Long() {31L, 32L}, cache.GetExtenderEntities(1).Select(Function(e) e.ExtenderEntityID).ToArray())
         Assert.Empty(cache.GetExtenderEntities(9))

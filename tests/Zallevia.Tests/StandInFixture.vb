@@ -42,9 +42,9 @@ Public Class StandInFixture
         End Get
     End Property
 
-    ''' <summary>Credentials of the SQL login on the stand-in, with this entities database.</summary>
-    Public Function Credentials(ByVal EntitiesDatabase As String) As UserCredentials
-        Return New UserCredentials("127.0.0.1," & Port, "ZalleviaUsers", EntitiesDatabase, False, 1, Login, Password, Nothing, False, 1, False)
+    ''' <summary>Credentials of the SQL login on the stand-in, with this entities database (and culture).</summary>
+    Public Function Credentials(ByVal EntitiesDatabase As String, Optional ByVal CultureID As Long = 1) As UserCredentials
+        Return New UserCredentials("127.0.0.1," & Port, "ZalleviaUsers", EntitiesDatabase, False, 1, Login, Password, Nothing, False, CultureID, False)
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
