@@ -237,7 +237,8 @@ Public Class ZalleviaAttachmentCategories
 
         p(1) = DataAction.GetDataParameter("@EntityID", SqlDbType.BigInt, EntityID)
         dt = DataAction.GetDataTableParametrized(strSQL, CommandType.StoredProcedure, p)
-        ' The top level is taken from rows whose ParentCategoryID is null. Deeper levels are
+        ' The top level is taken from rows whose ParentCategoryID is null, or equals the given
+        ' positive parent ID. Deeper levels are
         ' built only for a full load, by recursing into each new category's Children with the
         ' same table, so one query fills the whole tree.
         LoadCategoryData(Nothing, dt, bGetAllCategories)
@@ -257,7 +258,8 @@ Public Class ZalleviaAttachmentCategories
 
     ''' <summary>
     ''' Adds one category for each row of dtCategories whose ParentCategoryID matches
-    ''' ParentCategory, or is null when ParentCategory is Nothing. When bGetAllSubCategories is
+    ''' ParentCategory, or, when ParentCategory is Nothing, matches this collection's positive
+    ''' parent category ID or is null when it has none. When bGetAllSubCategories is
     ''' set, it repeats this for each new category's children. Rows whose parent chain never
     ''' reaches a null ParentCategoryID are never loaded. Because descent only starts from
     ''' null-parented rows, a loop of parent IDs in the data is not followed.
@@ -267,7 +269,9 @@ Public Class ZalleviaAttachmentCategories
         Dim strFilter As String
         Dim rowCategory As DataRow
         Dim CategoryCurrent As ZalleviaAttachmentCategory
-        If ParentCategory Is Nothing Then
+        If ParentCategory Is Nothing AndAlso m_intParentCategoryID > 0 Then
+            strFilter = "ParentCategoryID" & " = " & m_intParentCategoryID.ToString
+        ElseIf ParentCategory Is Nothing Then
             strFilter = "ParentCategoryID" & " is null"
         Else
             ' This uses DataTable.Select expression syntax, so a parent with ID 42 gives the
