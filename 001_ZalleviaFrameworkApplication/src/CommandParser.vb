@@ -182,14 +182,16 @@ Public Class CommandParser
             strItem = Left(strString, intPos - 1)
             If strItem <> "" Then
                 'we have a EntityName in the String
+                x = 0
                 intPos2 = 1
                 Do While intPos2 <= Len(strItem)
                     intPos = InStr(intPos2, strItem, MSI_COMMAND_SEPARATOR)
                     If intPos > 0 Then
                         intPos = intPos + 1
+                        x = x + 1
                         If x > 1 Then
                             'they have passed a command string with an EntityName and a CMD_ key word
-                            strItem = Mid(strString, intPos + 1)
+                            strItem = Mid(strString, intPos)
                             Exit Do
                         End If
                     Else
@@ -234,15 +236,18 @@ Public Class CommandParser
             mlngRecordID = -1
 
             If UCase(Left(strItem, 5)) = CMD_RECORD & MSI_PARAMETER_SEPARATOR Then
-                If IsNumeric(Mid(strItem, 6)) Then
-                    mlngRecordID = CInt(Mid(strItem, 6))
+                If IsWholeNumber(Mid(strItem, 6)) Then
+                    mlngRecordID = CLng(Mid(strItem, 6))
                 ElseIf UCase(strItem).Contains(CMD_PARAM) Then
-                    If IsNumeric(Mid(Left(strItem, InStr(strItem, MSI_COMMAND_SEPARATOR) - 1), 6)) Then
-                        mlngRecordID = CInt(Mid(Left(strItem, InStr(strItem, MSI_COMMAND_SEPARATOR) - 1), 6))
+                    If IsWholeNumber(Mid(Left(strItem, InStr(strItem, MSI_COMMAND_SEPARATOR) - 1), 6)) Then
+                        mlngRecordID = CLng(Mid(Left(strItem, InStr(strItem, MSI_COMMAND_SEPARATOR) - 1), 6))
                         strItem = Mid(strItem, InStr(strItem, MSI_COMMAND_SEPARATOR) + 1)     ' Chop off CMD_RECORD
                         If UCase(Left(strItem, 7)) = CMD_PARAM & PARAM_START_CHAR Then
                             ' This drops the 7-character Param prefix and the final character,
                             ' which is taken to be the closing char without checking it.
+                            If Len(Mid(strItem, 8)) = 0 Then
+                                Throw New ValroVanInvalidCommandStringException(strString)
+                            End If
                             aryItem = Split(Left(Mid(strItem, 8), Len(Mid(strItem, 8)) - 1), MSI_COMMAND_SEPARATOR)
                             For intPos = 0 To UBound(aryItem)
                                 intNext = InStr(aryItem(intPos), PARAM_EQUALS_CHAR)
@@ -266,13 +271,16 @@ Public Class CommandParser
                 mstrCommandType = CMD_ENTITY
                 ' An Entity command must carry a numeric record ID, otherwise the string is
                 ' rejected.
-                If IsNumeric(Mid(strItem, 7)) Then
-                    mlngRecordID = CInt(Mid(strItem, 7))
+                If IsWholeNumber(Mid(strItem, 7)) Then
+                    mlngRecordID = CLng(Mid(strItem, 7))
                 Else
                     Throw New ValroVanInvalidCommandStringException(strString)
                 End If
             ElseIf UCase(Left(strItem, 7)) = CMD_PARAM & PARAM_START_CHAR Then
                 mstrCommandType = CMD_PARAM
+                If Len(Mid(strItem, 8)) = 0 Then
+                    Throw New ValroVanInvalidCommandStringException(strString)
+                End If
                 aryItem = Split(Left(Mid(strItem, 8), Len(Mid(strItem, 8)) - 1), MSI_COMMAND_SEPARATOR)
                 For intPos = 0 To UBound(aryItem)
                     intNext = InStr(aryItem(intPos), PARAM_EQUALS_CHAR)
@@ -288,5 +296,9 @@ Public Class CommandParser
         End If
 
     End Sub
+
+    Private Function IsWholeNumber(ByVal strValue As String) As Boolean
+        Return IsNumeric(strValue) AndAlso CDbl(strValue) = Int(CDbl(strValue))
+    End Function
 
 End Class

@@ -55,6 +55,7 @@ Public Class ApplicationTests
         Assert.Equal("RECD", record.CommandType)
         Assert.Equal(42L, record.RecordID)
         Assert.Equal("Orders.RECD:42", record.CommandString)
+        Assert.Equal(3000000000L, Parse("Orders.RECD:3000000000").RecordID)
 
         ' A record with parameters, as a form name of a record opened with new-record parameters.
         Dim recordWithParameters As CommandParser = Parse("Orders.recd:7.PARAMS(Region=North.Rep=Ann)")
@@ -77,6 +78,7 @@ Public Class ApplicationTests
     Public Sub MalformedCommandStringsAreRefused()
         Assert.Throws(Of ZalleviaApplicationInvalidCommandStringException)(Function() Parse("Orders.ENTTY:first"))
         Assert.Throws(Of ZalleviaApplicationInvalidCommandStringException)(Function() Parse("Orders.PARAMS(Region)"))
+        Assert.Throws(Of ZalleviaApplicationInvalidCommandStringException)(Function() Parse("Orders.PARAMS("))
         Dim parser As CommandParser = Parse("Orders.PARAMS(Region=North)")
         Assert.Throws(Of ZalleviaApplicationInvalidCommandTypeException)(Sub() parser.CommandType = "OPEN")
         ' Changing the type discards the parameters.
