@@ -499,6 +499,7 @@ Public Const ENTITY_PLUG_IN_TYPE_MERGE As String = "ENTITY_PLUG_IN_TYPE_MERGE"
         ' ResourceManager.GetString resolves against the thread's current UI culture and
         ' returns Nothing when the key is absent.
         strReturn = mResourceManager.GetString(ResourceKey)
+        mstrResourceKey = ResourceKey
         'when user credentials are known, check for a culture specific version of the key
         If Not IsNothing(mUserCredentials) Then
             'if for some reason we cannot find the key as specified, use the plain resource string
