@@ -9,6 +9,7 @@ Imports Zallevia.Framework.ExceptionManagement
 Public Class CurrencyTypeCache
 
 	Private Shared s_instance As CurrencyTypeCache
+	Private Shared ReadOnly s_oInstanceLock As New Object
 
 	Private m_application As ValroVan
 	Private m_dataAction As DataAction
@@ -18,7 +19,6 @@ Public Class CurrencyTypeCache
 	' organizationID , currency type ID
 	Private Shared s_hshOrgFunctionalCurrencyType As New Dictionary(Of Long, Integer)
 	Private m_oSyncLock As New Object
-	Private m_oOrgSyncLock As New Object
 
 
 	''' <summary>
@@ -27,9 +27,11 @@ Public Class CurrencyTypeCache
 	''' <param name="Application">The application object</param>
     Public Shared Function Instance(ByVal Application As ValroVan) As CurrencyTypeCache
 		' Created on the first call only; the Application passed on later calls is ignored.
-		If s_instance Is Nothing Then
-			s_instance = New CurrencyTypeCache(Application)
-		End If
+		SyncLock s_oInstanceLock
+			If s_instance Is Nothing Then
+				s_instance = New CurrencyTypeCache(Application)
+			End If
+		End SyncLock
 
 		Return s_instance
 	End Function
@@ -98,7 +100,12 @@ Public Class CurrencyTypeCache
                 ' Type is set only when this call loaded the row; otherwise the cached entry is
                 ' returned.
                 If (Type Is Nothing) Then
-                    Type = s_hshCurrencyTypes(CurrencyTypeID)
+                    SyncLock m_oSyncLock
+                        s_hshCurrencyTypes.TryGetValue(CurrencyTypeID, Type)
+                    End SyncLock
+                    If (Type Is Nothing) Then
+                        Type = Me.CurrencyType(CurrencyTypeID, False)
+                    End If
                 End If
                 Return Type
 
@@ -166,7 +173,12 @@ Public Class CurrencyTypeCache
             If m_intMaxNumDigitsAfterDecimal = -1 Then
                 If Not (Me.MultipleCurrenciesInUse) Then
                     ' only one currency type, just get the num digits from that
-                    m_intMaxNumDigitsAfterDecimal = Me.FunctionalCurrencyType.NumDigitsAfterDecimal
+                    Dim oFunctionalType As CurrencyTypeData = Me.FunctionalCurrencyType
+                    If oFunctionalType Is Nothing Then
+                        ' No functional currency found; use the 2 digit fallback without caching it.
+                        Return 2
+                    End If
+                    m_intMaxNumDigitsAfterDecimal = oFunctionalType.NumDigitsAfterDecimal
                 Else
                     ' multiple currency types, get the max from them all
                     Dim oTemp As Object = m_dataAction.ExecuteScalar("SELECT MAX(NumDigitsAfterDecimal) FROM " & Me.m_strDBPrefix & "tbl_CurrencyTypes", DataServices.IZalleviaDataAction.DSLCacheSetting.BaseOnEntityEvents)
@@ -223,7 +235,12 @@ Public Class CurrencyTypeCache
                 End SyncLock
             Else
                 ' functional currency type id for this org is already cached
-                intCurrencyTypeID = s_hshOrgFunctionalCurrencyType(OrganizationID)
+                SyncLock (Me.m_oSyncLock)
+                    s_hshOrgFunctionalCurrencyType.TryGetValue(OrganizationID, intCurrencyTypeID)
+                End SyncLock
+                If (intCurrencyTypeID <= 0) Then
+                    Return Me.FunctionalCurrencyType(OrganizationID)
+                End If
             End If
             ' Only a positive ID reaches CurrencyType, and always without ForceRefresh, so cached
             ' data is reused.
@@ -248,7 +265,7 @@ Public Class CurrencyTypeCache
     ''' </summary>
     ''' <remarks>You can call this method to flush all cached currency type data</remarks>
     Public Sub Clear()
-		If s_hshCurrencyTypes.Count > 0 Then
+		If s_hshCurrencyTypes.Count > 0 OrElse s_hshOrgFunctionalCurrencyType.Count > 0 OrElse m_blnMultipleCurrenciesInUseCalculated OrElse m_intMaxNumDigitsAfterDecimal <> -1 Then
             SyncLock (Me.m_oSyncLock)
                 s_hshCurrencyTypes.Clear()
                 Me.s_hshOrgFunctionalCurrencyType.Clear()
@@ -287,7 +304,7 @@ Public Class CurrencyTypeCache
                                 If (Me.s_hshOrgFunctionalCurrencyType.ContainsKey(intID)) Then
                                     ' The organization ID is the key, so that organization's
                                     ' functional currency is looked up again on the next request.
-                                    SyncLock (Me.m_oOrgSyncLock)
+                                    SyncLock (Me.m_oSyncLock)
                                         Me.s_hshOrgFunctionalCurrencyType.Remove(intID)
                                     End SyncLock
                                 End If
