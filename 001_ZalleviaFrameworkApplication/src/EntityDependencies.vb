@@ -493,7 +493,7 @@ Public Class EntityDependencies
 		End If
 
 		For Each r As DataRow In dt.Rows
-			If String.Compare(strEntityBaseTable, System.Convert.ToString(r("COLUMNNAME")), True) = 0 AndAlso _
+			If String.Compare(strEntityBaseTable, System.Convert.ToString(r("REFERENCED_TABLE_NAME")), True) = 0 AndAlso _
 			  String.Compare(strFieldName, System.Convert.ToString(r("REFERENCED_COLUMN_NAME")), True) = 0 Then
 				' found in the list of forign keys, don't include
 				Return True
@@ -825,7 +825,7 @@ Public Class EntityDependencies
 			' and uniqueidentifier, are inserted unquoted. The type match trims and ignores
 			' case.
 			Case "NVARCHAR", "CHAR", "VARCHAR", "NCHAR", "NTEXT", "TEXT", "SYSNAME"
-				strRetVal = "'" & strValue & "'"
+				strRetVal = "'" & Replace(strValue, "'", "''") & "'"
 			Case Else
 				strRetVal = strValue
 		End Select
