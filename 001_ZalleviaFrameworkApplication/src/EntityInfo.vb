@@ -142,6 +142,7 @@ Public Class EntityInfo
             Next
         Catch ex As Exception
             If Not dt Is Nothing Then dt.Dispose()
+            Throw
         End Try
     End Sub
     Public Function GetEntityConstraints() As EntityConstraint()
@@ -167,7 +168,7 @@ Public Class EntityInfo
             strSql = "select EM.DisplayName, EA.AttributeValue from EntityMonitors EM " & _
                 "inner join vwEntityBaseViews EBV on EM.EntityID = EBV.EntityID and EBV.Type = 'Base View' " & _
                 "inner join EntityAttributes EA on EA.RecordID = EM.ID and EA.Name = 'Rule' " & _
-                "where EM.ID = EM.EntityID And EM.Active = 1 And (EBV.BaseEntityRecordID in ( {2} ) And EM.BaseEntityID = {1}) "
+                "where EM.ID = EM.EntityID And EM.Active = 1 And (EBV.BaseEntityRecordID in ( '{3}' ) And EM.BaseEntityID = {1}) "
 
             sSql = String.Format(strSql, mUserCredentials.EntitiesDatabase, Application.GetEntityBaseView(Constants.ENTITYMONITORS_ENTITY_NAME), Application.GetEntityBaseView(Constants.ENTITIES_ENTITY_NAME), strIn)
 
@@ -467,7 +468,7 @@ Public Class EntityInfo
             Return Nothing
         Else
             If Not mProjFieldPerms Is Nothing Then
-                If mProjFieldPerms.ZalleviaUserID <> mUserCredentials.ZalleviaUserID OrElse mProjFieldPerms.EntityID <> EntityID Then
+                If mProjFieldPerms.ZalleviaUserID = mUserCredentials.ZalleviaUserID AndAlso mProjFieldPerms.EntityID = EntityID Then
                     Return mProjFieldPerms ' use the cached field perms object
                 End If
             End If
@@ -1053,7 +1054,7 @@ Public Class EntityInfo
                     Exit Function
                 End If
             End If
-            If Not IsNumeric(subTypeGE.GetValue(subTypeGE.ParentSubType.SequenceField)) OrElse CInt(subTypeGE.GetValue(subTypeGE.ParentSubType.SequenceField)) = 0 Then
+            If Not IsNumeric(subTypeGE.GetValue(subTypeGE.ParentSubType.SequenceField)) OrElse CInt(subTypeGE.GetValue(subTypeGE.ParentSubType.SequenceField)) <= 0 Then
                 If Me.GetPermissions.Create <> EntityPermissionType.Allow Then
                     ZalleviaMessageBox.Show(Constants.RecordPermissionDeniedMessage(Me.EntityName, "Create"))
                     Exit Function
