@@ -123,10 +123,10 @@ Public Class EntityPlugIns
     ''' Any value that is not an EntityPlugIn throws InvalidCastException here.
     ''' </summary>
     Public Overloads Overrides Function Add(ByVal Value As Object) As Integer
-        Me.Add(CType(Value, EntityPlugIn))
+        Return Me.Add(CType(Value, EntityPlugIn))
     End Function
     Public Overloads Overrides Function Add(ByVal Value As Object, ByVal Key As String) As Integer
-        Me.Add(CType(Value, EntityPlugIn), Key)
+        Return Me.Add(CType(Value, EntityPlugIn), Key)
     End Function
 
 End Class
