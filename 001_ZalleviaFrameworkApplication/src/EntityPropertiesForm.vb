@@ -189,7 +189,7 @@ Public Class EntityPropertiesForm
             If mlngRecordcount > 1 Or mlngRecordcount = 0 Then
                 ' The pattern groups thousands: 1234567 shows as "1,234,567 Records". Exactly
                 ' one uses the singular.
-                Me.lblSize.Text = Format(mlngRecordcount, "#,###,###") + " " + CultureUtility.GetCultureLocal("*Localize: Entity Properties Name lbl", "Records", mUCred)
+                Me.lblSize.Text = Format(mlngRecordcount, "#,###,##0") + " " + CultureUtility.GetCultureLocal("*Localize: Entity Properties Name lbl", "Records", mUCred)
             Else
                 Me.lblSize.Text = Format(mlngRecordcount, "#,###,###") + " " + CultureUtility.GetCultureLocal("*Localize: Entity Properties Name lbl", "Record", mUCred)
             End If
@@ -665,9 +665,9 @@ Public Class EntityPropertiesForm
         If Me.tabPanel.Tabs(0).Visible = True Then
             Dim oGraphics As Graphics
             oGraphics = e.Graphics()
-            oGraphics.DrawLine(New Pen(SystemColors.InactiveCaption, 1), New Point(Me.lblContainsDisplay.Location.X, Me.cmdRefresh.Location.Y - 6), New Point(Me.cmdRefresh.Location.X + Me.cmdRefresh.Width, Me.cmdRefresh.Location.Y - 6))
+            oGraphics.DrawLine(SystemPens.InactiveCaption, New Point(Me.lblContainsDisplay.Location.X, Me.cmdRefresh.Location.Y - 6), New Point(Me.cmdRefresh.Location.X + Me.cmdRefresh.Width, Me.cmdRefresh.Location.Y - 6))
             oGraphics = e.Graphics()
-            oGraphics.DrawLine(New Pen(SystemColors.Window, 1), New Point(Me.lblContainsDisplay.Location.X, Me.cmdRefresh.Location.Y - 4), New Point(Me.cmdRefresh.Location.X + Me.cmdRefresh.Width, Me.cmdRefresh.Location.Y - 4))
+            oGraphics.DrawLine(SystemPens.Window, New Point(Me.lblContainsDisplay.Location.X, Me.cmdRefresh.Location.Y - 4), New Point(Me.cmdRefresh.Location.X + Me.cmdRefresh.Width, Me.cmdRefresh.Location.Y - 4))
         End If
 
     End Sub
