@@ -371,14 +371,21 @@ Partial Public Class ShowDependenciesForm
 
         ' The designer title serves as the lookup key, and the localised result is a format string
         ' that receives the entity name and record ID.
-        Me.Text = String.Format(BusinessLogic.CultureUtility.GetCultureLocal("Please wait while the dependencies are retrieved.", Me.Text, Me.UserCred), _EntityName, _RecordID.ToString)
+        Me.Text = String.Format(BusinessLogic.CultureUtility.GetCultureLocal(Me.Text, Me.Text, Me.UserCred), _EntityName, _RecordID.ToString)
 
         ' Resets the wait cursor that ShowDependencies sets before the dialog opens.
         Cursor.Current = Cursors.Default
     End Sub
+    Private Sub ShowDependenciesForm_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles MyBase.FormClosed
+        For Each img As Image In mDependentEntityImages.Values
+            img.Dispose()
+        Next
+        mDependentEntityImages.Clear()
+    End Sub
     Private Sub Dependencies_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles flexDependencies.DoubleClick
         With Me.flexDependencies
             Dim RowIndex As Integer = .Row
+            If RowIndex < .Rows.Fixed Then Exit Sub
             ' Columns are found by name, so this works even though the Entity and RecordID columns
             ' are hidden.
             Dim EntityIndex As Integer = .Cols("Entity").Index

@@ -107,6 +107,13 @@ Public Class RowCollection
         End Set
     End Property
 
+    ''' <summary>Number of fixed rows: the header row.</summary>
+    Public ReadOnly Property Fixed() As Integer
+        Get
+            Return 1
+        End Get
+    End Property
+
     ''' <summary>Height of new rows.</summary>
     Public Property DefaultSize() As Integer
         Get
