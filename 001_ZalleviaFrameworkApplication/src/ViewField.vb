@@ -1209,6 +1209,7 @@ Partial Public Class ViewField
                 End If
 
                 Dim iCount As Integer = 0
+                Dim lBaseSelectNum As Long = m_lTempSelectNum
                 '==================================================================================
                 'CALL RECURSIVE FUNCTION TO RETURN LINKED ENTITY FOR THE CHECKOUT
                 '==================================================================================
@@ -1227,8 +1228,8 @@ Partial Public Class ViewField
                         m_bAllowReadAccess = If(oEntityPermission.Read <> EntityPermissionType.Deny AndAlso oEntityPermission.Read <> EntityPermissionType.NotSet, True, False)
                     End If
                     ' The result ends in "=" so that GetLinkedFieldID can append the clicked row's
-                    ' ID as a number, for example "...WHERE zViewBase.OrderID=" followed by 42.
-                    m_sSelectSQL = "SELECT " & m_sTempJoinSQL & "." & m_sHyperlinkTargetField & m_sJoinSQL & " WHERE " & m_sJoinName & "." & FieldName & "="
+                    ' ID as a number, for example "...WHERE zViewBase0.OrderID=" followed by 42.
+                    m_sSelectSQL = "SELECT " & m_sTempJoinSQL & "." & m_sHyperlinkTargetField & m_sJoinSQL & " WHERE " & m_sJoinName & CStr(lBaseSelectNum) & "." & FieldName & "="
                 End If
                 '==================================================================================
                 If m_bHideDecrypted Then
