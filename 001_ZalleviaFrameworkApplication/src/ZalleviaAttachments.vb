@@ -228,6 +228,8 @@ Public Class ZalleviaAttachments
                     If AddAttachmentFile(AttachmentOperation.AddAttachment, .RecordID, File, lTransactionID) = True Then
                         If Not .CommitTransaction Then
                             .RollbackTransaction()
+                            lTransactionID = ""
+                            Return False
                         End If
                         ' Cleared after commit so the Finally block does not roll back a finished
                         ' transaction.
@@ -444,11 +446,12 @@ Public Class ZalleviaAttachments
                 Bytes = ds.Rows(0)("FileData")
                 ' FileMode.Create overwrites an existing file of the same name in the target
                 ' folder.
-                Dim fstream As New FileStream(LocalFileName, IO.FileMode.Create, FileAccess.Write)
-                ' Exactly FileSize bytes are written from the FileData array. If FileData is
-                ' shorter than FileSize, Write throws, and the method returns "".
-                fstream.Write(Bytes, 0, nLength)
-                fstream.Close()
+                Using fstream As New FileStream(LocalFileName, IO.FileMode.Create, FileAccess.Write)
+                    ' Exactly FileSize bytes are written from the FileData array. If FileData is
+                    ' shorter than FileSize, Write throws, and the method returns "".
+                    fstream.Write(Bytes, 0, nLength)
+                    fstream.Close()
+                End Using
             Catch oExp As Exception
                 ExceptionManager.Publish(oExp)
                 Return ""
@@ -484,21 +487,25 @@ Public Class ZalleviaAttachments
                     If AddAttachmentFile(AttachmentOperation.UpdateAttachment, .RecordID, File, lTransactionID) = True Then
                         If Not .CommitTransaction Then
                             .RollbackTransaction()
+                            lTransactionID = ""
+                            Return False
                         End If
                         lTransactionID = ""
                         RaiseEvent StatusUpdate(AttachmentOperation.UpdateAttachment, AttachmentSubOperation.StoreAttachmentInDB, 100)
                         ' Find depends on the primary key set in Refresh.
                         Dim aRow As DataRow = Me.Attachments.Rows.Find(ID)
-                        aRow.BeginEdit()
-                        aRow("Name") = .GetValue("Name")
-                        aRow("__UpdatedOn") = Now
-                        aRow("__UpdatedBy") = obj.UserCredentials.SQLLogin
-                        aRow("FilePath") = .GetValue("FilePath")
-                        Dim fi As New FileInfo(File)
-                        aRow("FileSize") = fi.Length
-                        aRow("__UpdatedBy") = m_App.UserCredentials.SQLLogin
-                        aRow("__UpdatedOn") = Now
-                        aRow.EndEdit()
+                        If aRow IsNot Nothing Then
+                            aRow.BeginEdit()
+                            aRow("Name") = .GetValue("Name")
+                            aRow("__UpdatedOn") = Now
+                            aRow("__UpdatedBy") = obj.UserCredentials.SQLLogin
+                            aRow("FilePath") = .GetValue("FilePath")
+                            Dim fi As New FileInfo(File)
+                            aRow("FileSize") = fi.Length
+                            aRow("__UpdatedBy") = m_App.UserCredentials.SQLLogin
+                            aRow("__UpdatedOn") = Now
+                            aRow.EndEdit()
+                        End If
                         Return True
                     Else
                         .RollbackTransaction()
@@ -623,8 +630,8 @@ Public Class ZalleviaAttachments
     Private Function GetPathFromExtension(ByVal FileExt As String) As String
         Dim Type As String
         Dim AppName As String
+        Dim hk As Microsoft.Win32.RegistryKey
         Try
-            Dim hk As Microsoft.Win32.RegistryKey
             'The RootKey will return a null string
             hk = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(FileExt, False)
             'Check to see whether a key was found or not.
@@ -639,6 +646,7 @@ Public Class ZalleviaAttachments
                     AppName = ""
                 Else
                     Type = hk.GetValue("").ToString
+                    hk.Close()
                     ' The extension key's default value names a file type. That type's
                     ' shell\open\command default value holds the command line.
                     hk = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(Type & "\shell\open\command", False)
@@ -660,6 +668,8 @@ Public Class ZalleviaAttachments
             oExp.Add("FileExt", FileExt)
             ExceptionManager.Publish(ex, oExp)
             AppName = ""
+        Finally
+            If hk IsNot Nothing Then hk.Close()
         End Try
         ' The type names are compared case-insensitively after trimming. For these types, and for
         ' an unknown extension, Nothing is returned instead of a command line.
@@ -695,7 +705,11 @@ Public Class ZalleviaAttachments
     ' NOTES: The method returns the category or nothing
     '*****************************************************************************
     Public Function GetCategory(ByVal AttachmentID As Long) As ZalleviaAttachmentCategory
-        Dim ogen As Zallevia.Framework.BusinessLogic.GenericEntity.MitaNexBase = m_App.GetEntityObject("Entity Attachment Categories", AttachmentID)
+        Dim oatt As Zallevia.Framework.BusinessLogic.GenericEntity.MitaNexBase = m_App.GetEntityObject("Entity Attachments", AttachmentID)
+        If oatt Is Nothing OrElse Not IsNumeric(oatt.GetValue("CategoryID")) Then
+            Return Nothing
+        End If
+        Dim ogen As Zallevia.Framework.BusinessLogic.GenericEntity.MitaNexBase = m_App.GetEntityObject("Entity Attachment Categories", CLng(oatt.GetValue("CategoryID")))
         ' Returns Nothing when no record is found for the given ID.
         If ogen Is Nothing Then
             Return Nothing
@@ -749,9 +763,10 @@ Public Class ZalleviaAttachments
             Try
                 ReDim Bytes(nLength)
                 Bytes = ds.Rows(0)("FileData")
-                Dim fstream As New FileStream(sLocalFile, IO.FileMode.Create, FileAccess.Write)
-                fstream.Write(Bytes, 0, nLength)
-                fstream.Close()
+                Using fstream As New FileStream(sLocalFile, IO.FileMode.Create, FileAccess.Write)
+                    fstream.Write(Bytes, 0, nLength)
+                    fstream.Close()
+                End Using
             Catch oExp As Exception
                 ExceptionManager.Publish(oExp)
                 Return ""
