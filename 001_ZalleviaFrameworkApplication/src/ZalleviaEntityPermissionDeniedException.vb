@@ -17,6 +17,9 @@
     Public Sub New(ByVal EntityName As String, _
      ByVal ZalleviaUserID As Long, ByVal PermissionRequested As String)
         MyBase.New(Constants.EntityPermissionDeniedException(EntityName, ZalleviaUserID, PermissionRequested), Nothing)
+        m_Entity = EntityName
+        m_ZalleviaUserID = ZalleviaUserID
+        m_PermissionRequested = PermissionRequested
     End Sub
 
     ''' <summary>
