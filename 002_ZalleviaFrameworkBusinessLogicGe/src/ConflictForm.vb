@@ -210,7 +210,7 @@ Partial Friend Class ConflictForm
             If Not ApplyChanges() Then
                 ' Keeps the wizard open after a failed merge so the user can pick another option.
                 bCancel = True
-                ZalleviaMessageBox.CultureMsgBox("Zallevia Record ChangesAn error occurred while applying changes.  Please see System Errors for more details.", "System ErrorsAn error occurred while applying changes.  Please see System Errors for more details.", FUserCredentials, MsgBoxStyle.OkCancel Or MsgBoxStyle.Critical Or MsgBoxStyle.Question, "Zallevia Record Changes", "Zallevia Record ChangesZallevia Record Changes", Nothing)
+                ZalleviaMessageBox.CultureMsgBox("Zallevia Record ChangesAn error occurred while applying changes.  Please see System Errors for more details.", "System ErrorsAn error occurred while applying changes.  Please see System Errors for more details.", FUserCredentials, MsgBoxStyle.OkOnly Or MsgBoxStyle.Critical, "Zallevia Record Changes", "Zallevia Record ChangesZallevia Record Changes", Nothing)
             Else
                 ' A successful merge also reports overwrite, so the caller saves the merged
                 ' record.
