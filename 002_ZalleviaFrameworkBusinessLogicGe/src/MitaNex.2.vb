@@ -60,7 +60,7 @@ Partial Public Class MitaNex
         Return "DECLARE @NewTempID AS INTEGER" & _
              Environment.NewLine & _
              "SET @NewTempID = " & strTempID & Environment.NewLine & _
-             "DECLARE @SequenceVal" & Environment.NewLine & _
+             "DECLARE @SequenceVal AS INTEGER" & Environment.NewLine & _
              "SET @SequenceVal = " & sSequenceIDValue & Environment.NewLine & _
              "DECLARE @NewSubTypeTempID AS INTEGER" & Environment.NewLine & _
              "SET @NewSubTypeTempID = ISNULL((SELECT MIN(PrimaryKeyID) FROM " & _entityInfo.BaseDatabase & CreateSQL & " " & GenerateFieldSQL(True, strTempID, False) & " WHERE PrimaryKeyID > 0),0)" & Environment.NewLine & _
@@ -291,7 +291,7 @@ Partial Public Class MitaNex
                 End If
                 Return _dataAction.GetDataParameter(paramName, SqlDbType.SmallDateTime, value)
             Case "DATE"
-                If Not IsValidDateString(value.ToString) Then
+                If value Is Nothing OrElse Not IsValidDateString(value.ToString) Then
                     If allowDBNull Then
                         value = DBNull.Value
                     Else
