@@ -544,10 +544,16 @@ Partial Public Class MitaNex
 
         Else
             ' This is the filename case
-            myReader = New System.Xml.XmlTextReader(FileName)
-            ' As with the cache reader, external resources are not resolved.
-            myReader.XmlResolver = Nothing
-            XMLParser.LoadGEFromXMLReader(myReader, Me, MergeSubTypes)
+            Try
+                myReader = New System.Xml.XmlTextReader(FileName)
+                ' As with the cache reader, external resources are not resolved.
+                myReader.XmlResolver = Nothing
+                XMLParser.LoadGEFromXMLReader(myReader, Me, MergeSubTypes)
+            Finally
+                If myReader Is Nothing = False Then
+                    myReader.Close()
+                End If
+            End Try
         End If
 
 
