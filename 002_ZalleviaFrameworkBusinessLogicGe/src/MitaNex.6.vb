@@ -174,7 +174,7 @@ Partial Public Class MitaNex
             ' create cannot do.
             bReturn = False
         Catch ex As Exception
-            Throw New MitaNexDatabaseOperationException(EntityName, StringDecoder.Decode("ᒾᓙᓍᓊᓝᓎ"), sql)
+            Throw New MitaNexDatabaseOperationException(EntityName, StringDecoder.Decode("ᒾᓙᓍᓊᓝᓎ"), sql, ex)
         End Try
         Return bReturn
     End Function
