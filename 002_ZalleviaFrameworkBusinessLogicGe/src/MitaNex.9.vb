@@ -62,7 +62,7 @@ Partial Public Class MitaNex
                     If Me.SubTypeLevel = 0 Then
                         sRecordVersionXML = "<NewEntityRecord><Entity>" & Me.EntityName & "</Entity><RecordId>" & RecordID.ToString & "</RecordId></NewEntityRecord>"
                     Else
-                        sRecordVersionXML = "<NewSubtypeRecord><RecordId>" & RecordID.ToString & "</RecordId><RecordName>" & sNameFieldValue & "</RecordName></NewSubtypeRecord>"
+                        sRecordVersionXML = "<NewSubtypeRecord><RecordId>" & RecordID.ToString & "</RecordId><RecordName>" & Global.System.Security.SecurityElement.Escape(sNameFieldValue) & "</RecordName></NewSubtypeRecord>"
                     End If
                 Else
                     sRecordVersionXML = TrimWhitespace(Me.m_sTempRecordChangeXML)
@@ -171,6 +171,7 @@ Partial Public Class MitaNex
             End If
             If xNode.ChildNodes(iChild).HasChildNodes Then
                 sDateModified = FindXmlValue(xNode.ChildNodes(iChild), sFieldName, bIsUpdatedField)
+                If sDateModified.Length > 0 Then Return sDateModified
             End If
 
 
@@ -203,7 +204,7 @@ Partial Public Class MitaNex
         For i = 1 To StopPos
             If Asc(Mid$(sInput, i, 1)) <> 13 AndAlso Asc(Mid$(sInput, i, 1)) <> 10 Then Exit For
         Next
-        If i >= StopPos Then Return ""
+        If i > StopPos Then Return ""
         Dim iFrontTrimStop As Integer
         iFrontTrimStop = i
         For i = StopPos To 1 Step -1
@@ -212,14 +213,15 @@ Partial Public Class MitaNex
         Return Mid$(sInput, iFrontTrimStop, i - iFrontTrimStop + 1)
     End Function
     Private Function ShowVersionCommentsDialog(ByVal sInput As String, ByRef Person As String, ByRef Title As String, ByRef Phone As String, ByRef Email As String) As String
-        Dim frm As New VersionCommentsForm(sInput)
-        If frm.ShowDialog = System.Windows.Forms.DialogResult.OK Then
-            Person = frm.NameValue
-            Title = frm.TitleValue
-            Phone = frm.PhoneValue
-            Email = frm.EmailValue
-            Return frm.CommentsValue
-        End If
+        Using frm As New VersionCommentsForm(sInput)
+            If frm.ShowDialog = System.Windows.Forms.DialogResult.OK Then
+                Person = frm.NameValue
+                Title = frm.TitleValue
+                Phone = frm.PhoneValue
+                Email = frm.EmailValue
+                Return frm.CommentsValue
+            End If
+        End Using
 
     End Function
 
