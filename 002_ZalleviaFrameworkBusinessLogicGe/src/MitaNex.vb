@@ -364,7 +364,7 @@ Partial Public Class MitaNex
     Private Sub RemoveDuplicateIDs(ByRef lDetailsIDs As Long())
 
         Dim MyHashTable As New Hashtable
-        Dim i As Integer, iKey As Integer
+        Dim i As Integer, iKey As Long
         Dim bDupsFound As Boolean = False
         For i = 0 To UBound(lDetailsIDs)
             If lDetailsIDs(i) > 0 Then
@@ -569,6 +569,7 @@ Partial Public Class MitaNex
                     End Try
 
                 Catch ex As Exception
+                    FinishTransaction(False, TransactionID, False, False)
                     Zallevia.Framework.ExceptionManagement.ExceptionManager.Publish(ex)
                     SetLastError(ex.Message)
                     SetLastUserError("")
