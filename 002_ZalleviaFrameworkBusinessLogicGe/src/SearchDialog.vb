@@ -654,7 +654,11 @@ Friend Class SearchDialog
                 cboOperator1.Text = GEBaseConstants.GetOperatorText("Does Not Equal", m_UserCredentials)
 
             Case ZalleviaCompare.Equals
-                cboOperator1.Text = GEBaseConstants.GetOperatorText("Equals", m_UserCredentials)
+                If cboOperator1.DataSource Is m_TextOperators Then
+                    cboOperator1.Text = GEBaseConstants.GetOperatorText("Equals (Case Insensitive)", m_UserCredentials)
+                Else
+                    cboOperator1.Text = GEBaseConstants.GetOperatorText("=", m_UserCredentials)
+                End If
 
             Case ZalleviaCompare.GreaterThan
                 cboOperator1.Text = GEBaseConstants.GetOperatorText(">", m_UserCredentials)
