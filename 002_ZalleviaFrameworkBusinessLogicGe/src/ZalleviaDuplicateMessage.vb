@@ -66,19 +66,20 @@ Public Class ZalleviaDuplicateMessage
                 Dim mesg As String = GEConstants.PotentialDuplicateRecordQueryMessage(cnt)
                 ' Potential duplicates use a form rather than a message box, and the chosen
                 ' action is read back from the form.
-                Dim frm As New DuplicateMessageForm
-                frm.Config(mesg, mParentGE.EntityDisplayName)
-                Dim dr As DialogResult = frm.ShowDialog()
+                Using frm As New DuplicateMessageForm
+                    frm.Config(mesg, mParentGE.EntityDisplayName)
+                    Dim dr As DialogResult = frm.ShowDialog()
 
-                ' Only Cancel and OK are mapped to an action.
-                Select Case dr
-                    Case DialogResult.Cancel
-                        Return DuplicateCheckMessageAction.ActionCancel
-                    Case DialogResult.OK
-                        ' The form is still referenced after ShowDialog returns, so the choice
-                        ' made on it can be read here.
-                        Return frm.DuplicateAction
-                End Select
+                    ' Only Cancel and OK are mapped to an action.
+                    Select Case dr
+                        Case DialogResult.Cancel
+                            Return DuplicateCheckMessageAction.ActionCancel
+                        Case DialogResult.OK
+                            ' The form is still referenced after ShowDialog returns, so the choice
+                            ' made on it can be read here.
+                            Return frm.DuplicateAction
+                    End Select
+                End Using
         End Select
 
     End Function
