@@ -278,6 +278,20 @@ Partial Public Class ZalleviaSubType
     End Sub
 
     ''' <summary>
+    ''' Loads every placeholder from its table row, so that items can be shifted or read
+    ''' without losing the link between a placeholder and its row.
+    ''' </summary>
+    Private Sub LoadPlaceholders()
+        Dim i As Integer
+        Dim loaded As MitaNexBase
+        For i = 0 To InnerList.Count - 1
+            If InnerList(i) Is Nothing Then
+                loaded = Me.Item(i)
+            End If
+        Next
+    End Sub
+
+    ''' <summary>
     ''' Sets all entities in the collection to be not dirty.
     ''' </summary>
     ''' <remarks></remarks>
@@ -372,7 +386,7 @@ Partial Public Class ZalleviaSubType
         ' Position is the loop variable passed by reference, so on a match it already holds
         ' the found index. A cancelled or unmatched search sets it to -1.
         For Position = StartPosition To Me.Count - 1
-            strfound = Me.GetValue(Position, Field).ToString
+            strfound = Convert.ToString(Me.GetValue(Position, Field))
             FoundOne = False
             If CaseInsensitive Then
                 strfound = UCase(strfound)
@@ -398,6 +412,10 @@ Partial Public Class ZalleviaSubType
                     FoundOne = smartCompare(strfound, CompareValue) <= 0
                 Case ZalleviaCompare.aoNotEquals
                     FoundOne = (smartCompare(strfound, CompareValue) <> 0)
+                    ' Values that are not both numbers or both dates are compared as text.
+                    If Not FoundOne AndAlso Not (IsNumeric(strfound) AndAlso IsNumeric(CompareValue)) AndAlso Not (IsDate(strfound) AndAlso IsDate(CompareValue)) Then
+                        FoundOne = String.Compare(strfound, CompareValue) <> 0
+                    End If
                 ' A value counts as null when it is Nothing or converts to False, so 0 or
                 ' False also matches.
                 Case ZalleviaCompare.aoIsNull
@@ -634,6 +652,7 @@ Partial Public Class ZalleviaSubType
         If NewPos > count - 1 OrElse NewPos < 0 Then
             Throw New System.ArgumentOutOfRangeException("NewPos", NewPos, GEConstants.IndexOutOfRangeMessage)
         End If
+        LoadPlaceholders()
         ' The reference option removes and then inserts, so NewPos counts after the removal.
         ' For example, moving 0 to 2 turns A,B,C,D into B,C,A,D.
         If MoveOption = ZalleviaMoveObjectOptions.aoReference Then
@@ -848,7 +867,7 @@ Partial Public Class ZalleviaSubType
     ''' Placeholders are skipped. They get no link values and no sequence number, and they are
     ''' not saved.
     ''' </summary>
-    Private Function SubTypeSave(ByVal ErrorString As String, ByVal TransactionID As String) As Boolean
+    Private Function SubTypeSave(ByRef ErrorString As String, ByVal TransactionID As String) As Boolean
         Dim bSuccess As Boolean
 
         Dim iSequenceID As Integer = 1
@@ -1027,6 +1046,7 @@ Partial Public Class ZalleviaSubType
             ' The comparison type comes from the first item's field metadata and applies to
             ' every row. With fewer than two items nothing is compared.
             If iHowMany > 0 Then
+                LoadPlaceholders()
                 ' get first object for its metadata
                 obj1 = CType(Me.InnerList(0), MitaNexBase)
                 df = obj1.GetField(Field)
@@ -1412,6 +1432,7 @@ Partial Public Class ZalleviaSubType
     ''' </summary>
     Public Overrides Sub RemoveAt(ByVal Index As Integer)
         CheckSQLGetAll()
+        LoadPlaceholders()
 
         If Index >= 0 AndAlso Index < Me.Count Then
             Dim ge As MitaNexBase = MyBase.Item(Index)
@@ -1519,8 +1540,8 @@ Partial Public Class ZalleviaSubType
     Public Overrides Sub Remove(ByVal Value As MitaNexBase)
         If Not (Value Is Nothing) Then
 
-            ' Instead of calling RemoveAt, this avoids lazy-loading the whole
-            ' collection for this object
+            ' Instead of calling RemoveAt, this removes the given object directly
+            ' from the collection
             If OnBeforeItemRemove(Value) Then
                 ' first, get the key value info for this record
                 ' We will most likely have just a RecordID key, but we don't know this
@@ -1546,6 +1567,7 @@ Partial Public Class ZalleviaSubType
 
                 ' The key is read before the removal. The removal happens whatever the ID, and
                 ' only a positive ID is then queued for deletion.
+                LoadPlaceholders()
                 MyBase.Remove(Value)
 
                 If del.ID > 0 Then
