@@ -381,10 +381,10 @@ Partial Friend Class FindDialog
                             ' Parent-table lists use the first column of the returned table,
                             ' whatever it is named.
                             tblFields2 = Me.GetParentTableDataSource(efm.Entity.Name, efm.Name)
-                            If tblFields2 IsNot Nothing Then
-                                tblValues = New DataTable
+                            tblValues = New DataTable
 
-                                tblValues.Columns.Add("Value", GetType(System.String))
+                            tblValues.Columns.Add("Value", GetType(System.String))
+                            If tblFields2 IsNot Nothing Then
                                 For Each f As DataRow In tblFields2.Rows
                                     Dim row As DataRow
                                     row = tblValues.Rows.Add()
