@@ -38,6 +38,9 @@ Partial Friend Class FindDialog
         LoadIcon()
 
     End Sub
+
+    Private Declare Function DestroyIcon Lib "user32.dll" (ByVal hIcon As IntPtr) As Boolean
+
     ''' <summary>
     ''' Set the form icon to be the same as the entity's icon.
     ''' </summary>
@@ -73,7 +76,18 @@ Partial Friend Class FindDialog
                 Dim filePath As String = oRepository.RetrieveObjectByName(strIcon).ToString()
                 ' The repository result is treated as a file path. Its bitmap is turned into an
                 ' icon handle for the form.
-                If Len(filePath) > 0 Then Me.Icon = System.Drawing.Icon.FromHandle(New Bitmap(filePath).GetHicon)
+                If Len(filePath) > 0 Then
+                    Using bmp As New Bitmap(filePath)
+                        Dim hIcon As IntPtr = bmp.GetHicon()
+                        Try
+                            Using tmpIcon As System.Drawing.Icon = System.Drawing.Icon.FromHandle(hIcon)
+                                Me.Icon = CType(tmpIcon.Clone(), System.Drawing.Icon)
+                            End Using
+                        Finally
+                            DestroyIcon(hIcon)
+                        End Try
+                    End Using
+                End If
             End If
         Catch ex As Exception
 
