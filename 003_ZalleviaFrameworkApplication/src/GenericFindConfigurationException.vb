@@ -17,6 +17,7 @@ Public Class GenericFindConfigurationException
 
     Public Sub New(ByVal UserCredentials As UserCredentials, ByVal EntityName As String, ByVal inner As Exception)
         MyBase.New(FindConstants.GenericFindConfigurationMessage(UserCredentials, EntityName), inner)
+        Me.m_EntityName = EntityName
     End Sub
 
     Protected Sub New(ByVal info As System.Runtime.Serialization.SerializationInfo, ByVal context As System.Runtime.Serialization.StreamingContext)
