@@ -40,6 +40,8 @@ Public Class SimpleFindDialog
     Private mFindDT As DataTable
     Private mMRUDT As DataTable
     Private mNewFindDT As DataTable
+
+    Private Declare Function DestroyIcon Lib "user32.dll" (ByVal hIcon As IntPtr) As Boolean
 #End Region
 
 #Region " Initialization "
@@ -91,7 +93,7 @@ Public Class SimpleFindDialog
             Me.btnSelect.Visible = True
             ' In SelectOnly mode the search box stops short of the Select button; otherwise it
             ' takes the full width.
-            Me.simpleSearchCtl.Width = Me.btnSelect.Left - (Me.simpleSearchCtl.Left - 10)
+            Me.simpleSearchCtl.Width = Me.btnSelect.Left - (Me.simpleSearchCtl.Left + 10)
         Else
             Me.btnSelect.Visible = False
             Me.simpleSearchCtl.Width = Me.Width - (Me.simpleSearchCtl.Left + 5)
@@ -121,7 +123,16 @@ Public Class SimpleFindDialog
                 If Len(strDefaultIcon) > 0 Then
                     ' The repository value is used as a bitmap file path; any failure is
                     ' swallowed and the current icon stays.
-                    Me.Icon = Icon.FromHandle(New Bitmap(strDefaultIcon).GetHicon())
+                    Using bmp As New Bitmap(strDefaultIcon)
+                        Dim hIcon As IntPtr = bmp.GetHicon()
+                        Try
+                            Using ico As Icon = Icon.FromHandle(hIcon)
+                                Me.Icon = CType(ico.Clone(), Icon)
+                            End Using
+                        Finally
+                            DestroyIcon(hIcon)
+                        End Try
+                    End Using
                 End If
             End If
 
@@ -204,7 +215,10 @@ Public Class SimpleFindDialog
                 End If
                 Return Me.ShowDialog(ParentForm)
             ElseIf mMode = FindMode.Search Then
-                ' Search only mode - just return OK
+                ' Search only mode - return OK, or Cancel when there is no SQL
+                If Me.SQL Is Nothing OrElse Me.SQL.Length = 0 Then
+                    Return DialogResult.Cancel
+                End If
                 Return DialogResult.OK
             End If
         End If
