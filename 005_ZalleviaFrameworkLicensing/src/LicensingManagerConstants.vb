@@ -355,7 +355,7 @@ End Class
   <Security.Permissions.SecurityPermissionAttribute(Security.Permissions.SecurityAction.Demand, SerializationFormatter:=True)> _
   Public Overrides Sub GetObjectData(ByVal info As System.Runtime.Serialization.SerializationInfo, ByVal context As System.Runtime.Serialization.StreamingContext)
     info.AddValue("UserName", m_UserName, GetType(String))
-    info.AddValue("ZalleviaUserID", m_ZalleviaUserID, GetType(String))
+    info.AddValue("ZalleviaUserID", m_ZalleviaUserID, GetType(Long))
     MyBase.GetObjectData(info, context)
   End Sub
 

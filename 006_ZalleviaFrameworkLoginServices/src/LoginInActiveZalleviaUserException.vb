@@ -139,7 +139,7 @@ Public Class LoginInActiveZalleviaUserException
         ' Adds the user name and ID before the base data. Renaming either key breaks reading
         ' exceptions that were serialized earlier.
         info.AddValue("UserName", mUserName, GetType(String))
-        info.AddValue("ZalleviaUserID", mZalleviaUserID, GetType(String))
+        info.AddValue("ZalleviaUserID", mZalleviaUserID, GetType(Long))
 
         MyBase.GetObjectData(info, context)
     End Sub
