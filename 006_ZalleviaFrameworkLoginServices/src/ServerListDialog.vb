@@ -40,18 +40,19 @@ Public Class ServerListDialog
             oState = New ZalleviaConnectionState(UserCredentials)
             ' The DB load replaces the list. The config load does not clear, so its entries add to
             ' whatever is already loaded.
-            m_dictServers.Clear()
             With oState
                 .LoadServerInfo(True)
+                m_dictServers.Clear()
                 For Each server In .Servers.Keys
                     m_dictServers.Add(server, server)
                 Next
             End With
             DisplayServers()
         Catch ex As Exception
-            ' Errors are published and swallowed. A failure after Clear leaves the dictionary
-            ' empty and the tree still showing its old nodes.
+            ' Errors are published and shown. A failed DB load leaves the dictionary
+            ' and the tree with their old servers.
             ExceptionManager.Publish(ex)
+            ExceptionManager.ShowSessionExceptionViewer()
         End Try
     End Sub
     Public Sub LoadServersFromConfigFile(Optional ByVal bCheckAlive As Boolean = False)
