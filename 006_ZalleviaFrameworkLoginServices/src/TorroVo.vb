@@ -740,7 +740,7 @@ Public Class TorroVo
                     ' for an empty name and for a Server value that reads back as Nothing.
                     ' Server was assigned from NameWInstance just above, so the result here
                     ' follows that name.
-                    bResult = Me.Server = ""
+                    bResult = bResult OrElse Me.Server = ""
                 Else
                     ' The last-known server was not found. The call returns True without
                     ' changing Server, Trusted or SQLLogin.
