@@ -1166,12 +1166,16 @@ Public Class ZalleviaObjectRepository
         Dlg.ApplySelection(PackageAndObject)
         ' PackageAndObject changes only when the user confirms with OK. On cancel it keeps the
         ' value passed in.
-        If Dlg.ShowDialog = System.Windows.Forms.DialogResult.OK Then
-            PackageAndObject = Dlg.GetSelectedPath
-            Return True
-        Else
-            Return False
-        End If
+        Try
+            If Dlg.ShowDialog = System.Windows.Forms.DialogResult.OK Then
+                PackageAndObject = Dlg.GetSelectedPath
+                Return True
+            Else
+                Return False
+            End If
+        Finally
+            Dlg.Dispose()
+        End Try
 
     End Function
 
@@ -1568,7 +1572,7 @@ Public Class ZalleviaObjectRepository
                         blnSuccess = blnSuccess And Not (RetrieveObjectToLocalPath(CLng(dr(StringDecoder.Decode("ᒲᒭ"))), AlwaysCheckForUpdates, dr, TargetDirectory & "\" & Trim(CStr(dr(StringDecoder.Decode("ᒵᓘᓌᓊᓕᒷᓊᓖᓎ")))), mvarDataAction.UserCredentials.AllowGUI) = "")
                     End If
                     l = l + 1
-                    bPercent = CByte(100 * (l \ i))
+                    If i > 0 Then bPercent = CByte((100 * l) \ i)
                     If bPercent <> bLastPercent Then
                         RaiseEvent RetrievePackageProgress(PackageID, bPercent)
                         bLastPercent = bPercent
@@ -1630,7 +1634,7 @@ Public Class ZalleviaObjectRepository
                 ' the version write below.
                 blnSuccess = blnSuccess And Not (RetrieveObjectToLocalPath(CLng(dr(StringDecoder.Decode("ᒲᒭ"))), True, Nothing, "", mvarDataAction.UserCredentials.AllowGUI) = "")
                 l = l + 1
-                bPercent = CByte(100 * (l \ i))
+                If i > 0 Then bPercent = CByte((100 * l) \ i)
                 If bPercent <> bLastPercent Then
                     RaiseEvent RetrievePackageProgress(PackageID, bPercent)
                     bLastPercent = bPercent
