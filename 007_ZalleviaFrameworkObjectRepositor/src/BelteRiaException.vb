@@ -43,7 +43,7 @@ Public Class BelteRiaException
     Protected Sub New(ByVal info As SerializationInfo, ByVal context As StreamingContext)
         MyBase.New(info, context)
         ' Retrieve relevant members from serialization
-        mstrObjectName = info.GetString("Message")
+        mstrObjectName = info.GetString("ObjectName")
     End Sub
 
     ''' <summary>
@@ -52,7 +52,7 @@ Public Class BelteRiaException
     <SecurityPermission(SecurityAction.Demand, SerializationFormatter:=True)> _
     Public Overrides Sub GetObjectData(ByVal info As SerializationInfo, ByVal context As StreamingContext)
         ' Serialize classes fields
-        info.AddValue("Message", mstrObjectName, GetType(String))
+        info.AddValue("ObjectName", mstrObjectName, GetType(String))
 
         ' Call MyBase last to serialize all base class members
         MyBase.GetObjectData(info, context)
