@@ -31,6 +31,8 @@ Module DatabaseContext
     Private m_bEnabled As Boolean
     ' cache of FileBlobIDs
     Private m_hDBCachedFileBlobIDs As Hashtable
+    ' cache of file IDs by record ID
+    Private m_hDBCachedRecordFileIDs As Hashtable
     Private m_hDBEntityRecIDs As Hashtable
     Private m_hFileDBKeys As Hashtable
     Private m_hFileBlobVersionStamps As Hashtable
@@ -177,8 +179,11 @@ Module DatabaseContext
                 regkey = Registry.LocalMachine.OpenSubKey(StringDecoder.Decode("ᒼᓂᒼᒽᒮᒶᓅᓅᒬᓞᓛᓛᓎᓗᓝᒬᓘᓗᓝᓛᓘᓕᒼᓎᓝᓅᓅᒬᓘᓗᓝᓛᓘᓕᓅᓅᒼᓎᓜᓜᓒᓘᓗᒉᒶᓊᓗᓊᓐᓎᓛᓅᓅᒮᓗᓟᓒᓛᓘᓗᓖᓎᓗᓝ"))
                 ' The second value is read only when the first is missing or empty. The "" default
                 ' keeps GetValue from returning Nothing.
-                Dim strValue As String = regkey.GetValue(StringDecoder.Decode("ᒽᒶᒹ"), "").ToString
-                If strValue = "" Then
+                Dim strValue As String = ""
+                If regkey IsNot Nothing Then
+                    strValue = regkey.GetValue(StringDecoder.Decode("ᒽᒶᒹ"), "").ToString
+                End If
+                If strValue = "" AndAlso regkey IsNot Nothing Then
                     strValue = regkey.GetValue(StringDecoder.Decode("ᒽᒮᒶᒹ"), "").ToString
                 End If
 
@@ -201,8 +206,7 @@ Module DatabaseContext
                 End If
                 Return strValue
             Catch ex As System.Exception
-                ' Any failure, including a missing key, is published, and the property then
-                ' returns Nothing.
+                ' Any failure is published, and the property then returns Nothing.
                 ExceptionManager.Publish(ex)
             Finally
                 ' This runs after Return as well, so the key is always closed once opened.
@@ -308,14 +312,13 @@ Module DatabaseContext
 
         Dim params As IDataParameter() = New IDataParameter(1) {}
         Dim sSQL As String = ""
-        If m_hDBCachedFileBlobIDs Is Nothing Then
-            m_hDBCachedFileBlobIDs = New Hashtable
+        If m_hDBCachedRecordFileIDs Is Nothing Then
+            m_hDBCachedRecordFileIDs = New Hashtable
         End If
-        ' Keys are a one-character prefix plus the number. GetCurrentFileBLOBAND uses the same
-        ' prefix and table for blob IDs, so a record ID and a blob ID with the same number share
-        ' one entry.
-        If m_hDBCachedFileBlobIDs.Contains(StringDecoder.Decode("ᓧ") & RecID.ToString) Then
-            sSQL = m_hDBCachedFileBlobIDs(StringDecoder.Decode("ᓧ") & RecID.ToString).ToString
+        ' Keys are a one-character prefix plus the number. Record IDs use their own table, apart
+        ' from the blob IDs that GetCurrentFileBLOBAND caches.
+        If m_hDBCachedRecordFileIDs.Contains(StringDecoder.Decode("ᓧ") & RecID.ToString) Then
+            sSQL = m_hDBCachedRecordFileIDs(StringDecoder.Decode("ᓧ") & RecID.ToString).ToString
         End If
 
         If sSQL = "" Then
@@ -347,7 +350,7 @@ Module DatabaseContext
             ' Only non-empty results are cached, so a record with no file ID queries the database
             ' on every call.
             If sSQL <> "" Then
-                m_hDBCachedFileBlobIDs(StringDecoder.Decode("ᓧ") & CType(RecID, String)) = sSQL
+                m_hDBCachedRecordFileIDs(StringDecoder.Decode("ᓧ") & CType(RecID, String)) = sSQL
             End If
         End If
         Return sSQL
@@ -372,9 +375,8 @@ Module DatabaseContext
         params(1) = hBlobFileNameParam
         params(2) = hBlobCompressFlagParam
 
-        ' This uses the m_sSchemaOwner field directly, not GetObjectRepositoryOwner, so the owner
-        ' stays empty until that property has been read at least once.
-        Dim sSQL As String = m_sSchemaOwner & StringDecoder.Decode("ᒗᓍᓋᓘᒗᓜᓙᒰᓎᓝᒾᓜᓎᓛᒯᓛᓘᓖᒭᒫᒾᓜᓎᓛ")
+        ' This reads GetObjectRepositoryOwner, so the owner is looked up if not yet known.
+        Dim sSQL As String = GetObjectRepositoryOwner & StringDecoder.Decode("ᒗᓍᓋᓘᒗᓜᓙᒰᓎᓝᒾᓜᓎᓛᒯᓛᓘᓖᒭᒫᒾᓜᓎᓛ")
         Try
             m_dao.ExecuteNonQueryParametrized(sSQL, CommandType.StoredProcedure, params)
         Catch ex As ZalleviaDataException
