@@ -50,8 +50,8 @@ Module FileBlobStore
             End If
             ' FileMode.Create replaces an existing file. The file is opened only after a row has
             ' been read.
-            fs = New IO.FileStream(FileName, IO.FileMode.Create, IO.FileAccess.Write)
             bytes = CType(reader(StringDecoder.Decode("ᒫᒵᒸᒫᒭᓊᓝᓊ")), Byte())
+            fs = New IO.FileStream(FileName, IO.FileMode.Create, IO.FileAccess.Write)
             iLength = bytes.Length
             fs.Write(bytes, 0, iLength)
             sRet = FileName
