@@ -277,8 +277,8 @@ Friend Class ObjectFileBrowser
                 ' The new name is stored before the refresh, so the refreshed list is built with
                 ' it already set.
                 Me.mstrSelectFile = strTempName
-                Me.RefreshListView()
-            Catch ex As BelteRiaException
+                Me.Invoke(New MethodInvoker(Sub() Me.RefreshListView()))
+            Catch ex As Exception
                 Zallevia.Framework.ExceptionManagement.ExceptionManager.Publish(ex)
                 MessageBox.Show(ex.Message, Me.Name, MessageBoxButtons.OK)
             End Try
