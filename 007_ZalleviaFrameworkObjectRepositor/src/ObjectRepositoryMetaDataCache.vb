@@ -117,31 +117,31 @@ Public Class ObjectRepositoryMetaDataCache
     Public Function GetObjectEntry(ByVal ObjectID As Long) As ObjectRepositoryMetaDataEntry
         Try
             If ObjectID > 0 Then
-                If mdtCache Is Nothing Then
-                    RefreshDataTableCache(False)
-                End If
-                If m_CacheTable.ContainsKey(ObjectID) Then
-                    Return m_CacheTable.Item(ObjectID)
-                Else
-                    ' Find depends on the primary key set in RefreshDataTableCache.
-                    Dim dr As DataRow = mdtCache.Rows.Find(ObjectID)
-                    If dr Is Nothing Then
-                        dr = GetRowFromDatabase(ObjectID, True)
+                SyncLock mLock
+                    If mdtCache Is Nothing Then
+                        RefreshDataTableCache(False)
                     End If
-                    If Not dr Is Nothing Then
-                        Dim entry As New ObjectRepositoryMetaDataEntry(dr)
-                        SyncLock mLock
-                            ' Another thread may have added this ID since the check. The entry is
-                            ' replaced, because Add would throw on a duplicate key.
+                    If m_CacheTable.ContainsKey(ObjectID) Then
+                        Return m_CacheTable.Item(ObjectID)
+                    Else
+                        ' Find depends on the primary key set in RefreshDataTableCache.
+                        Dim dr As DataRow = mdtCache.Rows.Find(ObjectID)
+                        If dr Is Nothing Then
+                            dr = GetRowFromDatabase(ObjectID, True)
+                        End If
+                        If Not dr Is Nothing Then
+                            Dim entry As New ObjectRepositoryMetaDataEntry(dr)
+                            ' If this ID is already present the entry is replaced, because Add
+                            ' would throw on a duplicate key.
                             If m_CacheTable.ContainsKey(ObjectID) Then
                                 m_CacheTable.Item(ObjectID) = entry
                             Else
                                 m_CacheTable.Add(ObjectID, entry)
                             End If
-                        End SyncLock
-                        Return entry
+                            Return entry
+                        End If
                     End If
-                End If
+                End SyncLock
             Else
                 Return Nothing
             End If
