@@ -146,7 +146,7 @@ Public Class ObjectRepositoryMetaDataEntry
         Get
             ' Unlike ServerLocation, the download paths are not trimmed, so surrounding spaces are
             ' kept.
-            Return CType(m_dr(clsObjectRepository.DOWNLOADPATH), String) & ""
+            Return m_dr(clsObjectRepository.DOWNLOADPATH).ToString
         End Get
     End Property
     Public ReadOnly Property ContextDownloadPath() As String
@@ -162,7 +162,7 @@ Public Class ObjectRepositoryMetaDataEntry
 
     Public ReadOnly Property ServerLocation() As String
         Get
-            Return (CType(m_dr(clsObjectRepository.SERVERLOC), String) & "").Trim
+            Return m_dr(clsObjectRepository.SERVERLOC).ToString.Trim
         End Get
     End Property
 
