@@ -11,17 +11,23 @@ Module ServiceHelper
 
         Try
             svcEventLog = New ServiceController(ServiceName)
-            ' Any service that is not running or starting, including a paused one, is started
-            ' before the command is sent.
-            If (svcEventLog.Status <> ServiceControllerStatus.Running) And _
+            ' A paused service is continued, and any other service that is not running or starting
+            ' is started, before the command is sent.
+            If svcEventLog.Status = ServiceControllerStatus.Paused Then
+                svcEventLog.Continue()
+            ElseIf (svcEventLog.Status <> ServiceControllerStatus.Running) And _
              (svcEventLog.Status <> ServiceControllerStatus.StartPending) Then
                 svcEventLog.Start()
             End If
+            svcEventLog.WaitForStatus(ServiceControllerStatus.Running)
 
             Select Case command
                 Case 0
                     ' start the service
-                    svcEventLog.Start()
+                    svcEventLog.Refresh()
+                    If svcEventLog.Status <> ServiceControllerStatus.Running Then
+                        svcEventLog.Start()
+                    End If
 
                 ' Values outside 0 to 255 send nothing.
                 Case 1 To 255

@@ -3,7 +3,7 @@
 ' Windows. It is not the service's code. It has only the members 007's ServiceHelper calls, and it
 ' carries out the requests that 007's DatabaseContext.CommitChangesToCache writes into the
 ' temporary folder ("ObjectRepository-*.request", one value a line: the action, then its data).
-'   - The service always counts as running; Start does nothing.
+'   - The service always counts as running; Start, Continue, Refresh and WaitForStatus do nothing.
 '   - ExecuteCommand carries out every waiting request and deletes it, which ends the client's wait.
 '   - Action 1 (commit a downloaded object) moves the file named by the first data line from the
 '     temporary folder to the cache folder of the second line. The other actions (registration,
@@ -23,6 +23,15 @@ Public Class ServiceController
     End Property
 
     Public Sub Start()
+    End Sub
+
+    Public Sub [Continue]()
+    End Sub
+
+    Public Sub Refresh()
+    End Sub
+
+    Public Sub WaitForStatus(ByVal DesiredStatus As ServiceControllerStatus)
     End Sub
 
     Public Sub ExecuteCommand(ByVal Command As Integer)
