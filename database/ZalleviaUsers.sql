@@ -14,21 +14,6 @@ INSERT INTO ZalleviaUsers (ID, UserID, UserName, IsActive) VALUES (601, 'login_a
 INSERT INTO ZalleviaUsers (ID, UserID, UserName, IsActive) VALUES (602, 'login_inactive', 'Inactive Login User', 0)
 GO
 
--- 008 GalneTia ------------------------------------------------------------------------------------
--- The Sync Repository Objects records that the synchronizer's wizard lists (by name) from the users
--- database: the same records as the entity in database/ZalleviaEntities.sql. The wizard's repository
--- users are the active users of vwUsers above.
-CREATE TABLE SyncRepositoryObjects (
-    ID bigint NOT NULL PRIMARY KEY,
-    Name nvarchar(100) NOT NULL UNIQUE)
-GO
-CREATE VIEW vwSyncRepositoryObjects AS
-    SELECT ID, Name FROM SyncRepositoryObjects
-GO
-INSERT INTO SyncRepositoryObjects (ID, Name) VALUES (801, 'Desktop Sync')
-INSERT INTO SyncRepositoryObjects (ID, Name) VALUES (802, 'Boot Sync')
-GO
-
 -- 005 Licensing ---------------------------------------------------------------------------------
 -- What LicensingManager.AssignUserLicense and DeactivateUserLicense call in the users database,
 -- over the licence tables of database/ZalleviaEntities.sql: the licences open for assignment

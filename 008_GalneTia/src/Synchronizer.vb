@@ -269,9 +269,10 @@ Public Class Synchronizer
             Next
 
         Catch ex As Exception
-            ' The first failure stops the remaining objects. The error is published and the
-            ' completed event below is still raised.
+            ' The first failure stops the remaining objects. The error is published and
+            ' rethrown, so the completed event below is not raised.
             ExceptionManager.Publish(ex)
+            Throw
         End Try
 
         RaiseEvent Sync(Me, New SyncEventArgs(New SynchronizationItem(ItemType.AllObjects, ""), True, ""))
@@ -433,7 +434,7 @@ Public Class Synchronizer
         Dim strSQL As String
         Dim oTable As DataTable = Nothing
         If Me.IsSyncEntityCreated Then
-            strSQL = "SELECT ID, Name FROM " & m_UserCredentials.UsersDatabase & ".dbo.vwSyncRepositoryObjects ORDER BY Name ASC"
+            strSQL = "SELECT ID, Name FROM " & m_sDatabase & ".dbo.vwSyncRepositoryObjects ORDER BY Name ASC"
             oTable = m_DataAction.GetDataTable(strSQL, IZalleviaDataAction.DSLCacheSetting.Data)
         End If
         Return oTable
@@ -563,8 +564,9 @@ Public Class Synchronizer
         Dim strSQL As String = ""
         strSQL = GetObjectQuery(False)
         Dim oTable As DataTable = m_DataAction.GetDataTable(strSQL, IZalleviaDataAction.DSLCacheSetting.Data)
-        ' The key on ObjectID lets the exclusion table be searched by key. If the query returns
-        ' the same ObjectID twice, setting the key throws.
+        ' The key on ObjectID lets the exclusion table be searched by key. Repeated ObjectIDs
+        ' are reduced to one row before the key is set.
+        oTable = oTable.DefaultView.ToTable(True, oTable.Columns(0).ColumnName)
         oTable.PrimaryKey = New DataColumn() {oTable.Columns(0)}
 
         Return oTable
