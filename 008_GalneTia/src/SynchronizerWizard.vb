@@ -295,16 +295,19 @@ Public Class SynchronizerWizard
                     If aptCustom.Checked Then
                         ' The drop-down's ValueMember is "Name", so the name, not an ID, is stored
                         ' here.
-                        m_sync.ConfigureOption = ddlSyncRepObjName.SelectedValue.ToString
+                        m_sync.ConfigureOption = Convert.ToString(ddlSyncRepObjName.SelectedValue)
                         m_sync.IncludeRelatedSyncs = chkBoxIncludeRelatedSyncs.Checked
                         If m_sync.ConfigureOption = "" Then
                             bAllowed = False
+                            pnlIntro.Visible = True
+                            pnlObjectGrid.Visible = False
+                            btnPrevious.Enabled = False
                             ZalleviaMessageBox.CultureMsgBox("GalneTia.SynchronizerWizard.NavigateToPage.ConfigureOption",
                    "Sync Repository Object Name must be provided before proceeding.", m_oUserCredential,
     MsgBoxStyle.Information, "Zallevia Object Repository Synchronizer - Missing Information", "GalneTia.SynchronizerWizard.Title", Nothing)
                         End If
                     End If
-                    ConfigureObjectsPage()
+                    If bAllowed Then ConfigureObjectsPage()
                 End If
             Case WizardPage.Synchronize
                 ''
@@ -528,6 +531,9 @@ Public Class SynchronizerWizard
             Me.DialogResult = Windows.Forms.DialogResult.OK
 
         Catch ex As Exception
+            btnPrevious.Enabled = True
+            btnCancel.Enabled = True
+            btnFinish.Enabled = True
             Dim args(1) As String
             args(0) = ex.Message
             ZalleviaMessageBox.CultureMsgBox("GalneTia.SynchronizerWizard.Finish.Error",

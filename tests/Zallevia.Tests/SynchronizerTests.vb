@@ -233,7 +233,7 @@ Public Class SynchronizerTests
                         Assert.Equal("Downloading all out of date Objects...", find("lblSynchronizeStatus").Text)
                         Assert.Contains("An error occurred while attempting to synchronize the Object Repository Objects.", Published(before))
                         Assert.Equal(DialogResult.None, wizard.DialogResult)
-                        Assert.False(find("btnFinish").Enabled)
+                        Assert.True(find("btnFinish").Enabled)
                     Catch ex As Exception
                         failure = ex
                     Finally
