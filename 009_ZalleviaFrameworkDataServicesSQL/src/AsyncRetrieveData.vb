@@ -150,7 +150,7 @@ Public Class AsyncRetrieveData
 
             'the callback will be executed when a result is returned with a support thread from the
             'ThreadPool - we use the SqlCommand object as the state object
-            _AsyncResult = cmd.BeginExecuteReader(callback, cmd, CommandBehavior)
+            _AsyncResult = cmd.BeginExecuteReader(callback, cmd, CommandBehavior Or System.Data.CommandBehavior.CloseConnection)
 
             ' If the query finished synchronously, the callback already ran and cleared
             ' _AsyncResult, and the assignment above has just restored it. Clearing it again keeps
@@ -185,7 +185,17 @@ Public Class AsyncRetrieveData
         Dim cmd As SqlCommand
         Dim msg As String = ""
 
-        If _bCancelRequested Then Exit Sub
+        If _bCancelRequested Then
+            cmd = CType(ar.AsyncState, SqlCommand)
+            If cmd IsNot Nothing AndAlso cmd.Connection IsNot Nothing Then
+                Try
+                    cmd.EndExecuteReader(ar).Close()
+                Catch
+                End Try
+                cmd.Connection.Close()
+            End If
+            Exit Sub
+        End If
         Try
             cmd = CType(ar.AsyncState, SqlCommand)
             If Not cmd Is Nothing Then
@@ -194,7 +204,7 @@ Public Class AsyncRetrieveData
                 End If
 
                 ' On success neither the command nor the connection is closed here. The connection
-                ' stays open for the reader.
+                ' stays open for the reader and closes when the reader is closed.
                 _oDR = cmd.EndExecuteReader(ar)
                 ' Marks completion so that BeginGetDataReader can tell the callback already ran.
                 _bCancelSuccess = True
@@ -241,6 +251,7 @@ Public Class AsyncRetrieveData
             ' cancel. The instance is freed before the delegate runs, so the delegate may start
             ' another query.
             _strLastError = msg
+            _bCancelSuccess = True
             _AsyncResult = Nothing
             If Not _bCancelRequested Then
                 If Not _dataReaderDel Is Nothing Then
@@ -313,7 +324,8 @@ Public Class AsyncRetrieveData
         Get
             ' IsCompleted can turn True before the callback clears _AsyncResult. In that window,
             ' InProcess is True and this is False.
-            Return If(_AsyncResult Is Nothing, False, Not _AsyncResult.IsCompleted)
+            Dim ar As IAsyncResult = _AsyncResult
+            Return If(ar Is Nothing, False, Not ar.IsCompleted)
         End Get
     End Property
 
