@@ -60,7 +60,7 @@ Public Class Constants
     End Function
 
     Public Shared Function GetSQLTimedOutException(ByVal ex As System.Data.SqlClient.SqlException, ByVal SQL As String, ByVal ConnectionString As String) As ZalleviaDataTimeoutException
-        Throw New ZalleviaDataTimeoutException(ex.Number, 210, _
+        Return New ZalleviaDataTimeoutException(ex.Number, 210, _
                                              GetResourceString(Constants.SQL_TIMEOUT_MESSAGE), SQL, _
                                              ConnectionString, ex)
     End Function
