@@ -276,6 +276,8 @@ Friend Module SqlConnectionManager
 			Return sSavePointName
 		Catch ex As SqlException
 			Throw New ZalleviaDataException(10800, 250, Constants.GetResourceString(CharShiftDecoder.UnshiftChars("ᒾᒷᒪᒫᒵᒮᓈᒽᒸᓈᒫᒮᒰᒲᒷ")), "", database, ex)
+		Catch ex As ZalleviaDataException
+			Throw
 		Catch ex As Exception
 			Throw New ZalleviaDataException(10810, 250, Constants.GetResourceString(CharShiftDecoder.UnshiftChars("ᒾᒷᒪᒫᒵᒮᓈᒽᒸᓈᒫᒮᒰᒲᒷ")), "", database, ex)
 		End Try
@@ -307,7 +309,9 @@ Friend Module SqlConnectionManager
 					CloseConnection(connection)
 					t.OTFTransaction.Dispose()
 					' free up the transaction slot
-					DirectCast(sOTFTransactions(CharShiftDecoder.UnshiftChars("ᓤ") & server & CharShiftDecoder.UnshiftChars("ᓦ") & database), ConnectionPool).ActiveTransactions.Remove(sTransactionID)
+					SyncLock oLock
+						DirectCast(sOTFTransactions(CharShiftDecoder.UnshiftChars("ᓤ") & server & CharShiftDecoder.UnshiftChars("ᓦ") & database), ConnectionPool).ActiveTransactions.Remove(sTransactionID)
+					End SyncLock
 				End Try
 			End If
 		End If
@@ -332,7 +336,9 @@ Friend Module SqlConnectionManager
 				' make sure we dispose of our transaction/connection object
 				CloseConnection(connection)
 				t.OTFTransaction.Dispose()
-				DirectCast(sOTFTransactions(CharShiftDecoder.UnshiftChars("ᓤ") & server & CharShiftDecoder.UnshiftChars("ᓦ") & database), ConnectionPool).ActiveTransactions.Remove(sTransactionID)
+				SyncLock oLock
+					DirectCast(sOTFTransactions(CharShiftDecoder.UnshiftChars("ᓤ") & server & CharShiftDecoder.UnshiftChars("ᓦ") & database), ConnectionPool).ActiveTransactions.Remove(sTransactionID)
+				End SyncLock
 			End Try
 		End If
 	End Sub
@@ -375,7 +381,11 @@ Friend Class ConnectionPool
 	Public ReadOnly Property ActiveTransactions() As Hashtable
 		Get
 			If m_ActiveTransactions Is Nothing Then
-				m_ActiveTransactions = New Hashtable
+				SyncLock lock
+					If m_ActiveTransactions Is Nothing Then
+						m_ActiveTransactions = New Hashtable
+					End If
+				End SyncLock
 			End If
 			Return m_ActiveTransactions
 		End Get

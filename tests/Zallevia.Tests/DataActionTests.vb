@@ -131,5 +131,6 @@ Public Class DataActionTests
 
         Dim wrong As New UserCredentials("127.0.0.1," & Server.Port, "ZalleviaUsers", "DataActionErrors", False, 1, StandInFixture.Login, "wrong", Nothing, False, 1, False)
         Assert.Equal(18456, Assert.Throws(Of ZalleviaDataLoginException)(Function() New DataAction(wrong).ExecuteScalar("SELECT 1")).ErrorNumber)
+        Assert.Equal(18456, Assert.Throws(Of ZalleviaDataLoginException)(Function() New DataAction(wrong).BeginTransaction()).ErrorNumber)
     End Sub
 End Class
