@@ -100,9 +100,9 @@ Public NotInheritable Class CultureStringMetadataSingleton
         ' Loads all metadata from db if it hasn't been done yet
         ' Should be locked in a high-use, low-update scenario
         ' otherwise read-write lock needed
-        If m_tmpdvMetaData IsNot Nothing Then
-            ' A view that is already built is returned without loading. It is Nothing only
-            ' before the first load or after a failed one.
+        If m_tmpdvMetaData IsNot Nothing AndAlso m_reloading Then
+            ' A view that is already built is returned without loading unless a reload has been
+            ' requested. It is Nothing only before the first load or after a failed one.
             Return m_tmpdvMetaData
         End If
 
