@@ -362,12 +362,13 @@ Public MustInherit Class EntityBaseViewFieldMetaData
     Public ReadOnly Property [JoinedEntityBaseDatabase]() As String
         Get
             ' Table 0 is searched by its primary key with the single value Entity, so that key
-            ' must be one column. When the first check passes, the lookup runs a second time
-            ' to read the value.
-            If CurrentRow.Table.DataSet.Tables(0).Rows.Find(Entity)("BaseDatabase") Is Nothing Then
+            ' must be one column. The found row is kept and its value read when the checks
+            ' pass.
+            Dim JoinedRow As DataRow = CurrentRow.Table.DataSet.Tables(0).Rows.Find(Entity)
+            If JoinedRow Is Nothing OrElse IsDBNull(JoinedRow("BaseDatabase")) Then
                 Return Nothing
             Else
-                Return Trim(CurrentRow.Table.DataSet.Tables(0).Rows.Find(Entity)("BaseDatabase"))
+                Return Trim(JoinedRow("BaseDatabase"))
             End If
 
         End Get
@@ -377,10 +378,11 @@ Public MustInherit Class EntityBaseViewFieldMetaData
     Public ReadOnly Property [JoinedEntityBaseView]() As String
         Get
             ' Same table 0 lookup by Entity as JoinedEntityBaseDatabase, reading BaseView.
-            If CurrentRow.Table.DataSet.Tables(0).Rows.Find(Entity)("BaseView") Is Nothing Then
+            Dim JoinedRow As DataRow = CurrentRow.Table.DataSet.Tables(0).Rows.Find(Entity)
+            If JoinedRow Is Nothing OrElse IsDBNull(JoinedRow("BaseView")) Then
                 Return Nothing
             Else
-                Return Trim(CurrentRow.Table.DataSet.Tables(0).Rows.Find(Entity)("BaseView"))
+                Return Trim(JoinedRow("BaseView"))
             End If
 
         End Get
@@ -390,10 +392,11 @@ Public MustInherit Class EntityBaseViewFieldMetaData
     Public ReadOnly Property [JoinedEntityBaseTable]() As String
         Get
             ' Same table 0 lookup by Entity as JoinedEntityBaseDatabase, reading BaseTable.
-            If CurrentRow.Table.DataSet.Tables(0).Rows.Find(Entity)("BaseTable") Is Nothing Then
+            Dim JoinedRow As DataRow = CurrentRow.Table.DataSet.Tables(0).Rows.Find(Entity)
+            If JoinedRow Is Nothing OrElse IsDBNull(JoinedRow("BaseTable")) Then
                 Return Nothing
             Else
-                Return Trim(CurrentRow.Table.DataSet.Tables(0).Rows.Find(Entity)("BaseTable"))
+                Return Trim(JoinedRow("BaseTable"))
             End If
 
         End Get
