@@ -582,10 +582,11 @@ Public MustInherit Class EntityFieldMetaData
         Get
             ' This looks up the joined entity's row in Tables(0) by primary key, so that table
             ' needs a primary key that JoinedEntity values match. Find throws
-            ' MissingPrimaryKeyException when no key is defined. The row is found twice: once
-            ' for the test and once for the value.
-            If Not Me.CurrentRow.Table.DataSet.Tables(0).Rows.Find(Me.JoinedEntity).Item(StringDecoder.Decode("ᒫᓊᓜᓎᒭᓊᓝᓊᓋᓊᓜᓎ")) Is Nothing Then
-                Return Trim$(CStr(Me.CurrentRow.Table.DataSet.Tables(0).Rows.Find(Me.JoinedEntity).Item(StringDecoder.Decode("ᒫᓊᓜᓎᒭᓊᓝᓊᓋᓊᓜᓎ"))))
+            ' MissingPrimaryKeyException when no key is defined. The row is found once and
+            ' used for both the test and the value.
+            Dim Row As DataRow = Me.CurrentRow.Table.DataSet.Tables(0).Rows.Find(Me.JoinedEntity)
+            If Not Row Is Nothing AndAlso Not IsDBNull(Row.Item(StringDecoder.Decode("ᒫᓊᓜᓎᒭᓊᓝᓊᓋᓊᓜᓎ"))) Then
+                Return Trim$(CStr(Row.Item(StringDecoder.Decode("ᒫᓊᓜᓎᒭᓊᓝᓊᓋᓊᓜᓎ"))))
             Else
                 Return Nothing
             End If
@@ -596,8 +597,9 @@ Public MustInherit Class EntityFieldMetaData
         Get
             ' Same lookup as JoinedEntityBaseDatabase, against Tables(0) keyed by
             ' JoinedEntity.
-            If Not Me.CurrentRow.Table.DataSet.Tables(0).Rows.Find(Me.JoinedEntity).Item(StringDecoder.Decode("ᒫᓊᓜᓎᒿᓒᓎᓠ")) Is Nothing Then
-                Return Trim$(CStr(Me.CurrentRow.Table.DataSet.Tables(0).Rows.Find(Me.JoinedEntity).Item(StringDecoder.Decode("ᒫᓊᓜᓎᒿᓒᓎᓠ"))))
+            Dim Row As DataRow = Me.CurrentRow.Table.DataSet.Tables(0).Rows.Find(Me.JoinedEntity)
+            If Not Row Is Nothing AndAlso Not IsDBNull(Row.Item(StringDecoder.Decode("ᒫᓊᓜᓎᒿᓒᓎᓠ"))) Then
+                Return Trim$(CStr(Row.Item(StringDecoder.Decode("ᒫᓊᓜᓎᒿᓒᓎᓠ"))))
             Else
                 Return Nothing
             End If
@@ -608,8 +610,9 @@ Public MustInherit Class EntityFieldMetaData
         Get
             ' Same lookup as JoinedEntityBaseDatabase, against Tables(0) keyed by
             ' JoinedEntity.
-            If Not Me.CurrentRow.Table.DataSet.Tables(0).Rows.Find(Me.JoinedEntity).Item(StringDecoder.Decode("ᒫᓊᓜᓎᒽᓊᓋᓕᓎ")) Is Nothing Then
-                Return Trim$(CStr(Me.CurrentRow.Table.DataSet.Tables(0).Rows.Find(Me.JoinedEntity).Item(StringDecoder.Decode("ᒫᓊᓜᓎᒽᓊᓋᓕᓎ"))))
+            Dim Row As DataRow = Me.CurrentRow.Table.DataSet.Tables(0).Rows.Find(Me.JoinedEntity)
+            If Not Row Is Nothing AndAlso Not Row.Item(StringDecoder.Decode("ᒫᓊᓜᓎᒽᓊᓋᓕᓎ")) Is Nothing Then
+                Return Trim$(CStr(Row.Item(StringDecoder.Decode("ᒫᓊᓜᓎᒽᓊᓋᓕᓎ"))))
             Else
                 Return Nothing
             End If
