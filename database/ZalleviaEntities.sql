@@ -279,8 +279,7 @@ GO
 -- 010 BusinessLogic -----------------------------------------------------------------------------
 -- The culture strings that CultureUtility reads through spGetCultureStringMetadata, whose four
 -- result sets MetadataLoader keys and relates: the strings, their locals, each string with its
--- category, and the categories. The loader keys the third set on the category too, so each
--- category here holds one string. Culture 1 is the built-in culture, whose text is the base string.
+-- category, and the categories. Culture 1 is the built-in culture, whose text is the base string.
 CREATE TABLE Cultures (
     ID bigint NOT NULL PRIMARY KEY,
     Culture nvarchar(20) NOT NULL)
@@ -321,9 +320,11 @@ INSERT INTO CultureStringCategories VALUES (1, 'Buttons')
 INSERT INTO CultureStringCategories VALUES (2, 'Menus')
 INSERT INTO CultureStrings (ID, Name, BaseString, CategoryID) VALUES (1, 'Button.Cancel', 'Cancel', 1)
 INSERT INTO CultureStrings (ID, Name, BaseString, CategoryID) VALUES (2, 'Menu.File', 'File', 2)
+INSERT INTO CultureStrings (ID, Name, BaseString, CategoryID) VALUES (3, 'Button.Close', 'Close', 1)
 INSERT INTO CultureStringLocals (ID, CultureStringID, CultureID, LocalString) VALUES (1, 1, 2, 'Annuler')
 INSERT INTO CultureStringLocals (ID, CultureStringID, CultureID, LocalString) VALUES (2, 1, 3, 'Abbrechen')
 INSERT INTO CultureStringLocals (ID, CultureStringID, CultureID, LocalString) VALUES (3, 2, 2, 'Fichier')
+INSERT INTO CultureStringLocals (ID, CultureStringID, CultureID, LocalString) VALUES (4, 3, 2, 'Fermer')
 GO
 -- The entities that extend another, per entities database (ExtenderEntityMetaDataCache): two
 -- extenders of Applications (1), and GE Order Notes (22), which extends GE Orders (21).

@@ -80,7 +80,7 @@ Friend Class MetadataLoader
             ''---------------------CATEGORY TO APPLIACTION ENTITY RELATIONSHIP--------------
             relColParent = ds.Tables(0).Columns(CULTURESTRING_FIELD_ID)
             relColChild = New DataColumn(0) {}
-            relColChild(0) = ds.Tables(2).Columns(CULTURESTRING_CATEGORY_FIELD_ID)
+            relColChild(0) = ds.Tables(2).Columns(CULTURESTRING_FIELD_ID)
 
             ' The variables r0_2 and r1_3 are reused. ds.Relations keeps each relation after Add,
             ' so overwriting the variable loses nothing.
@@ -91,7 +91,7 @@ Friend Class MetadataLoader
             EntityCol = ds.Tables(0).Columns(CULTURESTRING_CATEGORY_FIELD_ID) 'Id in CultureString table
             ChildCol = ds.Tables(2).Columns(CULTURESTRING_CATEGORY_FIELD_ID) 'Id in CultureSting category table
 
-            r1_3 = New DataRelation(CULTURESTRING_TO_CULTURESTRING_CATEGORY, EntityCol, ChildCol)
+            r1_3 = New DataRelation(CULTURESTRING_TO_CULTURESTRING_CATEGORY, EntityCol, ChildCol, False)
             ds.Relations.Add(r1_3)
 
 
@@ -100,7 +100,7 @@ Friend Class MetadataLoader
             relColChild = New DataColumn(0) {}
             relColChild(0) = ds.Tables(3).Columns(CULTURESTRING_CATEGORY_FIELD_ID)
 
-            r1_3 = New DataRelation(RELATION_RECORD_CULTURESTRING_FIELD, relColParent, relColChild(0))
+            r1_3 = New DataRelation(RELATION_RECORD_CULTURESTRING_FIELD, relColParent, relColChild(0), False)
             ds.Relations.Add(r1_3)
 
             ''-----------------SPECIFY APPLICATION ENTITY ID FIELD AS THE PRIMARY KEY---------

@@ -92,6 +92,8 @@ Public Class BusinessLogicTests
 
         Assert.Equal("Annuler", CultureUtility.GetCultureLocal("Cancel", 2, french))
         Assert.Equal("Annuler", CultureUtility.GetCultureLocal("Button.Cancel", "Cancel", french))
+        ' Cancel and Close share a category.
+        Assert.Equal("Fermer", CultureUtility.GetCultureLocal("Close", 2, french))
         Assert.Equal("File", CultureUtility.GetCultureLocal("menu.file", "Any text", german))
         Assert.Equal("Not stored", CultureUtility.GetCultureLocal("No.Such.String", "Not stored", french))
         Assert.Equal("Abbrechen", CultureUtility.GetCultureLocal(1, "", german))
