@@ -33,7 +33,11 @@ Public NotInheritable Class MetadataSingleton
         Get
             'Fix to mantis 691 - only reload once when a cache clear happens.  So, if multiple reads are against the table prior to reloading, the table
             'will only get reloaded once.  This is an issue for entities  which are very slow to load.
-            If reload Then m_reloading = False 'this will force one reload
+            If reload Then
+                SyncLock m_readwritelock
+                    m_reloading = False 'this will force one reload
+                End SyncLock
+            End If
             Return ms_instance
         End Get
     End Property
