@@ -524,7 +524,7 @@ Partial Public Class DataAction
         ' we map it to TransactionID and make sure that TransactionID
         ' has it's value set, executing a transaction begin if necessary.
         If TransactionID <> "" Then
-            ' per Jira issue AF-470, if the caller specified a specific transaction Id in a
+            ' if the caller specified a specific transaction Id in a
             ' method call, then if the transaction count is zero, throw an exception, as 
             ' there is an invalid attempt to perform transaction processing operations against 
             ' a transaction that does not exist.

@@ -31,7 +31,7 @@ Public NotInheritable Class MetadataSingleton
 
     Public Shared ReadOnly Property Instance(ByVal reload As Boolean) As MetadataSingleton
         Get
-            'Fix to mantis 691 - only reload once when a cache clear happens.  So, if multiple reads are against the table prior to reloading, the table
+            'Only reload once when a cache clear happens.  So, if multiple reads are against the table prior to reloading, the table
             'will only get reloaded once.  This is an issue for entities  which are very slow to load.
             If reload Then
                 SyncLock m_readwritelock

@@ -24,7 +24,7 @@ Public Module CultureUtility
 
     End Function
 
-    ' FPPS-2660 : Added the CategoryID so that the method could fetch the unique culture strings
+    ' Added the CategoryID so that the method could fetch the unique culture strings
     ' Purpose : implements the GetCultureLocal method - GETS THE LOCALIZED VERSION OF THE STRING.
     ' NOTE : THIS METHOD IS TO BE USED AS AN ALIAS FOR THE CULTURE STRINGS FOUND IN 
     ' THE CULTURESTRING ENTITY.
@@ -128,7 +128,7 @@ Public Module CultureUtility
                 da = New DataAction(UserCredentials)
 
 
-                ' FPPS-2660: Get the auto generated category ID
+                ' Get the auto generated category ID
                 If mMissingCultureStrCategoryId <= 0 Then
                     ' The category ID is kept in the module field for the life of the process.
                     ' While it is 0 or less, every call repeats this lookup. DirectCast
@@ -433,7 +433,7 @@ Public Module CultureUtility
                                                     ByVal CultureID As Long, _
                                                    ByVal DisplayName As String, _
                                                    ByVal UserCredentials As UserCredentials) As String
-        'FPPS-3256:By default set the AutoMapDisplayName as False as we want to recognize control when
+        'By default set the AutoMapDisplayName as False as we want to recognize control when
         'DisplayName needs to be auto mapped
         Return GetDisplayNameWithCulture(CultureStringID, CultureID, False, DisplayName, UserCredentials)
 
@@ -455,7 +455,7 @@ Public Module CultureUtility
                                                ByVal DisplayName As String, _
                                                ByVal UserCredentials As UserCredentials) As String
 
-        ' fpps-2173 - don't honor the AutoMapDisplayName if our culture is set to the built-in culture ID.
+        ' don't honor the AutoMapDisplayName if our culture is set to the built-in culture ID.
         If CultureID <= 0 Then Return DisplayName
         ' This is the same built-in culture test as in GetCultureLocal. A non-numeric
         ' attribute leaves -1, which never matches.
