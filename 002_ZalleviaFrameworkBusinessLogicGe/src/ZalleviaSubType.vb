@@ -1445,25 +1445,24 @@ Partial Public Class ZalleviaSubType
                 ' We will most likely have just a RecordID key, but we don't know this
                 ' in the GE layer, so we need to get the first field in the Fields collection
                 ' that is a key field.
-                Dim entity As MitaNexBase = CType(ge, MitaNexBase)
 
                 Dim keyText As String
                 ' The key text comes from the first name field. Without one, it comes from the
                 ' $PARENTSEQUENCE field.
                 Dim IDFld As String = "$PARENTSEQUENCE"
-                For Each df As ZalleviaDataFieldBase In entity.Fields
+                For Each df As ZalleviaDataFieldBase In ge.Fields
                     If df.IsNameField Then
                         IDFld = df.Name
                         Exit For
                     End If
                 Next
                 keyText = ""
-                If Not entity.GetValue(IDFld) Is Nothing Then
-                    keyText = Convert.ToString(entity.GetValue(IDFld))
+                If Not ge.GetValue(IDFld) Is Nothing Then
+                    keyText = Convert.ToString(ge.GetValue(IDFld))
                 End If
-                Dim del As New EntityGroup(entity.RecordID, keyText)
+                Dim del As New EntityGroup(ge.RecordID, keyText)
 
-                If entity.RecordID > 0 Then
+                If ge.RecordID > 0 Then
                     If m_deletedSubTypeRecordInfoList Is Nothing Then
                         m_deletedSubTypeRecordInfoList = New List(Of EntityGroup)()
                     End If
@@ -1471,7 +1470,7 @@ Partial Public Class ZalleviaSubType
                     ' Look for any multi-column linking here.
                     ' If a field links to the parent ID and the column is marked as owning its related records,
                     ' the delete must cascade down to them; otherwise it must not.
-                    For Each df As ZalleviaDataFieldBase In entity.Fields
+                    For Each df As ZalleviaDataFieldBase In ge.Fields
                         ' A cascade is queued only for a sub-type link to $PARENTSEQUENCE with
                         ' a positive numeric value whose embedded object owns its record.
                         If df.LinkType = FieldLinkType.SubType AndAlso
@@ -1547,23 +1546,22 @@ Partial Public Class ZalleviaSubType
                 ' We will most likely have just a RecordID key, but we don't know this
                 ' in the GE layer, so we need to get the first field in the Fields collection
                 ' that is a key field.
-                Dim entity As MitaNexBase = CType(Value, MitaNexBase)
 
 
                 Dim keyText As String
                 Dim IDFld As String = "$PARENTSEQUENCE"
-                For Each df As ZalleviaDataFieldBase In entity.Fields
+                For Each df As ZalleviaDataFieldBase In Value.Fields
                     If df.IsNameField Then
                         IDFld = df.Name
                         Exit For
                     End If
                 Next
                 keyText = ""
-                If Not entity.GetValue(IDFld) Is Nothing Then
-                    keyText = Convert.ToString(entity.GetValue(IDFld))
+                If Not Value.GetValue(IDFld) Is Nothing Then
+                    keyText = Convert.ToString(Value.GetValue(IDFld))
                 End If
 
-                Dim del As New EntityGroup(entity.RecordID, keyText)
+                Dim del As New EntityGroup(Value.RecordID, keyText)
 
                 ' The key is read before the removal. The removal happens whatever the ID, and
                 ' only a positive ID is then queued for deletion.
@@ -1576,7 +1574,7 @@ Partial Public Class ZalleviaSubType
                     End If
 
 
-                    For Each df As ZalleviaDataFieldBase In entity.Fields
+                    For Each df As ZalleviaDataFieldBase In Value.Fields
                         If df.LinkType = FieldLinkType.SubType AndAlso
                             String.Compare(df.LinkedEntityField, "$PARENTSEQUENCE", True) = 0 Then
                             ' this field links to our parent ID.
