@@ -252,11 +252,11 @@ Partial Public Class MitaNex
 
     Public Overrides Function GetRecordVersion() As Long
         ' Only -1, which NewRecord sets, maps to version 1. A RecordID of 0, left by a failed
-        ' licence or permission check, returns the stored _lastRecordId instead.
+        ' licence or permission check, returns the stored _loadedRecordVersion instead.
         If Me.RecordID = -1 Then
             Return 1
         Else
-            Return _lastRecordId
+            Return _loadedRecordVersion
         End If
     End Function
 
@@ -361,7 +361,7 @@ Partial Public Class MitaNex
 
     Private Function TryLoadFromDatabase() As Boolean
         ' Loads the record from the database (does not check the cache).
-        _lastRecordId = GetLatestRecordVersion()
+        _loadedRecordVersion = GetLatestRecordVersion()
 
         Dim dt As System.Data.DataTable
 

@@ -283,7 +283,7 @@ Partial Public Class MitaNex
         vParms(9).Direction = ParameterDirection.Output
         vParms(9).Value = 0
         _dataAction.ExecuteNonQueryParametrized(sTargetDS, CommandType.StoredProcedure, vParms)
-        _lastRecordId = Me.GetLatestRecordVersion
+        _loadedRecordVersion = Me.GetLatestRecordVersion
 
         If Me.RecordHistoryOmitObjectData = False Then
             UpdateRecordHistoryVersion(CLng(vParms(9).Value), _isCreatePending)

@@ -419,7 +419,7 @@ Partial Public Class MitaNex
 
             ' The dialog can appear only for an existing top-level record whose compared
             ' values differ.
-            If (_lastRecordId <> lngRecentVersion) AndAlso (RecordID > 0) AndAlso
+            If (_loadedRecordVersion <> lngRecentVersion) AndAlso (RecordID > 0) AndAlso
            (Me.SubTypeLevel = 0) Then
                 ' Without a UI, a detected conflict does not block the save.
                 If (ShowUI) Then

@@ -25,7 +25,7 @@ Partial Public Class MitaNex
     Private _deleteStarted As Boolean
     Private _isCreatePending As Boolean
     Private _isCompleted As Boolean = False
-    Private _lastRecordId As Long = 0
+    Private _loadedRecordVersion As Long = 0
     Private _hasDuplicates As Boolean
     Private _duplicateIds() As Long
     Private _dataFields As ZalleviaDataFieldsBase
