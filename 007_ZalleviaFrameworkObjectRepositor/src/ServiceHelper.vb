@@ -7,31 +7,31 @@ Imports System.IO.File
 Module ServiceHelper
     ' Sends a command to the service
     Public Function ControlService(ByVal ServiceName As String, ByVal command As Integer, ByVal WaitForFileRefresh As Boolean, ByVal FileName As String) As Boolean
-        Dim svcEventLog As ServiceController
+        Dim svcRepositoryService As ServiceController
 
         Try
-            svcEventLog = New ServiceController(ServiceName)
+            svcRepositoryService = New ServiceController(ServiceName)
             ' A paused service is continued, and any other service that is not running or starting
             ' is started, before the command is sent.
-            If svcEventLog.Status = ServiceControllerStatus.Paused Then
-                svcEventLog.Continue()
-            ElseIf (svcEventLog.Status <> ServiceControllerStatus.Running) And _
-             (svcEventLog.Status <> ServiceControllerStatus.StartPending) Then
-                svcEventLog.Start()
+            If svcRepositoryService.Status = ServiceControllerStatus.Paused Then
+                svcRepositoryService.Continue()
+            ElseIf (svcRepositoryService.Status <> ServiceControllerStatus.Running) And _
+             (svcRepositoryService.Status <> ServiceControllerStatus.StartPending) Then
+                svcRepositoryService.Start()
             End If
-            svcEventLog.WaitForStatus(ServiceControllerStatus.Running)
+            svcRepositoryService.WaitForStatus(ServiceControllerStatus.Running)
 
             Select Case command
                 Case 0
                     ' start the service
-                    svcEventLog.Refresh()
-                    If svcEventLog.Status <> ServiceControllerStatus.Running Then
-                        svcEventLog.Start()
+                    svcRepositoryService.Refresh()
+                    If svcRepositoryService.Status <> ServiceControllerStatus.Running Then
+                        svcRepositoryService.Start()
                     End If
 
                 ' Values outside 0 to 255 send nothing.
                 Case 1 To 255
-                    svcEventLog.ExecuteCommand(command)
+                    svcRepositoryService.ExecuteCommand(command)
 
             End Select
 
@@ -62,8 +62,8 @@ Module ServiceHelper
             ' Any failure, including the timeout, is published and returned as False.
             Return False
         Finally
-            If svcEventLog Is Nothing = False Then
-                svcEventLog.Close()
+            If svcRepositoryService Is Nothing = False Then
+                svcRepositoryService.Close()
             End If
         End Try
 
