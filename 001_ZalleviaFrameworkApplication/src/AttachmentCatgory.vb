@@ -238,9 +238,8 @@ Public Class ZalleviaAttachmentCategories
         p(1) = DataAction.GetDataParameter("@EntityID", SqlDbType.BigInt, EntityID)
         dt = DataAction.GetDataTableParametrized(strSQL, CommandType.StoredProcedure, p)
         ' The top level is taken from rows whose ParentCategoryID is null, or equals the given
-        ' positive parent ID. Deeper levels are
-        ' built only for a full load, by recursing into each new category's Children with the
-        ' same table, so one query fills the whole tree.
+        ' positive parent ID. Deeper levels are built only for a full load, by recursing into each
+        ' new category's Children with the same table, so one query fills the whole tree.
         LoadCategoryData(Nothing, dt, bGetAllCategories)
 
     End Sub
