@@ -182,9 +182,9 @@ Module DatabaseContext
                 Dim strValue As String = ""
                 If regkey IsNot Nothing Then
                     strValue = regkey.GetValue(StringDecoder.Decode("ᒽᒶᒹ"), "").ToString
-                End If
-                If strValue = "" AndAlso regkey IsNot Nothing Then
-                    strValue = regkey.GetValue(StringDecoder.Decode("ᒽᒮᒶᒹ"), "").ToString
+                    If strValue = "" Then
+                        strValue = regkey.GetValue(StringDecoder.Decode("ᒽᒮᒶᒹ"), "").ToString
+                    End If
                 End If
 
                 'retrieve the application path from the environment
