@@ -206,8 +206,6 @@ Public Class AsyncRetrieveData
                 ' On success neither the command nor the connection is closed here. The connection
                 ' stays open for the reader and closes when the reader is closed.
                 _oDR = cmd.EndExecuteReader(ar)
-                ' Marks completion so that BeginGetDataReader can tell the callback already ran.
-                _bCancelSuccess = True
             End If
         Catch ex As Exception
             Dim bFlag As Boolean = False
@@ -251,6 +249,7 @@ Public Class AsyncRetrieveData
             ' cancel. The instance is freed before the delegate runs, so the delegate may start
             ' another query.
             _strLastError = msg
+            ' Marks completion so that BeginGetDataReader can tell the callback already ran.
             _bCancelSuccess = True
             _AsyncResult = Nothing
             If Not _bCancelRequested Then
