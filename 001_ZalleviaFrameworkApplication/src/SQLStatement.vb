@@ -335,15 +335,15 @@ Public Class SQLStatement
     Public Overridable Function GetRowCountSQL() As String
         Dim str As String
 
-        ' Only SELECT, FROM and WHERE go into the derived table. SQL Server rejects ORDER BY
+        ' Everything but the ORDER BY goes into the derived table. SQL Server rejects ORDER BY
         ' there without TOP, and every selected expression needs a column name. GROUP BY and
-        ' HAVING are left out too, so a grouped statement is counted by its ungrouped rows.
+        ' HAVING are kept, so a grouped statement is counted by its groups.
         ' SQL Server requires the alias a on the derived table.
         str = "SELECT COUNT(*) FROM (SELECT " & SELECTClause.Text & " FROM " & FROMClause.Text
         If (WHEREClause IsNot Nothing) AndAlso (WHEREClause.Text.Trim.Length > 0) Then
             str = str & " WHERE " & WHEREClause.Text
         End If
-        str = str & ") a"
+        str = str & GetGroupingSQL() & ") a"
         Return str
     End Function
 
@@ -404,12 +404,12 @@ Public Class SQLStatement
                 ' Mapping ".dbo." to ".." lets "Db.dbo.View.Col" and "Db..View.Col" compare
                 ' equal with the rewritten SELECT items.
                 OrderByFields(i) = OrderByFields(i).Replace(".dbo.", "..").Trim
-                If OrderByFields(i).ToUpper.Contains("ASC") Then
-                    ' The character before the direction is cut as well, leaving the bare
-                    ' field for comparing and appending.
-                    OrderByFields(i) = OrderByFields(i).Substring(0, OrderByFields(i).ToUpper.IndexOf("ASC") - 1).Trim
-                ElseIf OrderByFields(i).ToUpper.Contains("DESC") Then
-                    OrderByFields(i) = OrderByFields(i).Substring(0, OrderByFields(i).ToUpper.IndexOf("DESC") - 1).Trim
+                If OrderByFields(i).ToUpper.EndsWith(" ASC") Then
+                    ' Only a trailing direction word is cut, with the space before it, leaving
+                    ' the bare field for comparing and appending.
+                    OrderByFields(i) = OrderByFields(i).Substring(0, OrderByFields(i).ToUpper.LastIndexOf(" ASC")).Trim
+                ElseIf OrderByFields(i).ToUpper.EndsWith(" DESC") Then
+                    OrderByFields(i) = OrderByFields(i).Substring(0, OrderByFields(i).ToUpper.LastIndexOf(" DESC")).Trim
                 End If
                 ' Expressions (items holding a space) and items already holding ".." are left
                 ' as they are. Any other prefix is replaced, so "o.Total" with Database
@@ -457,9 +457,8 @@ Public Class SQLStatement
                 strSQL &= " WHERE " & WHEREClause.Text
             End If
 
-            ' The ORDER BY text is copied unchanged. GROUP BY and HAVING are not carried into
-            ' the new statement.
-            strSQL &= " ORDER BY " & ORDERBYClause.Text
+            ' GROUP BY, HAVING and the ORDER BY text are copied unchanged.
+            strSQL &= GetGroupingSQL() & " ORDER BY " & ORDERBYClause.Text
             ' Whenever an ORDER BY exists, a new statement is returned even if nothing was
             ' appended. Me comes back only when there is no ORDER BY, or after a published
             ' error.
@@ -524,12 +523,13 @@ Public Class SQLStatement
             Else
                 strWhereClause = " WHERE " & Me.WHEREClause.Text
             End If
+            strWhereClause &= GetGroupingSQL()
             strSelectList = Me.SELECTClause.Text.Trim
             lTopCount = -1
             ' A leading numeric TOP n caps the rows. With "TOP 100 a, b", PageSize 20 and
             ' PageIndex 3, the inner TOP becomes 60. With TOP 50 it stays 50, so page 3 holds
             ' rows 41 to 50.
-            If strSelectList.Length > 3 AndAlso String.Compare(strSelectList.Substring(0, 3), "TOP", True) = 0 Then
+            If strSelectList.Length > 3 AndAlso String.Compare(strSelectList.Substring(0, 3), "TOP", True) = 0 AndAlso Char.IsWhiteSpace(strSelectList(3)) Then
                 ' we'll modify the select list and possibly the page size
                 strSelectList = strSelectList.Substring(3).Trim
                 IIndex = strSelectList.IndexOf(" ")
@@ -610,6 +610,7 @@ Public Class SQLStatement
             Else
                 strWhereClause = " WHERE " & Me.WHEREClause.Text
             End If
+            strWhereClause &= GetGroupingSQL()
 
             ' BETWEEN is inclusive, so page 3 of 20 asks for __RowNumber 41 to 60. The final
             ' ORDER BY runs against Ordered_View, so its stripped names must be output columns
@@ -628,6 +629,20 @@ Public Class SQLStatement
         End Try
     End Function
 
+    ''' <summary>
+    ''' The GROUP BY and HAVING of the statement, each led by a space, for the SQL built from its
+    ''' clauses; an empty string when it has neither.
+    ''' </summary>
+    Private Function GetGroupingSQL() As String
+        Dim str As String = ""
+        If (GROUPBYClause IsNot Nothing) AndAlso (GROUPBYClause.Text.Trim.Length > 0) Then
+            str = " GROUP BY " & GROUPBYClause.Text
+        End If
+        If (HAVINGClause IsNot Nothing) AndAlso (HAVINGClause.Text.Trim.Length > 0) Then
+            str = str & " HAVING " & HAVINGClause.Text
+        End If
+        Return str
+    End Function
 
     Private m_DataAction As DataServices.DataAction
     Private m_SQLScanner As SQLScanner
