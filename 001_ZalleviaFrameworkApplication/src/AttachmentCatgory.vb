@@ -148,8 +148,11 @@ Public Class ZalleviaAttachmentCategory
             ' The child collection is created on first use and kept for the category's
             ' lifetime. It shares this category's entity and has Me as its ParentCategory, so
             ' categories added to it get this category's ID as their ParentID. It holds no
-            ' items until LoadCategoryData or Add fills it.
-            If m_cChildren Is Nothing Then
+            ' items until LoadCategoryData or Add fills it. A category made with the public
+            ' constructor has no parent collection, so its children name no entity.
+            If m_cChildren Is Nothing AndAlso ParentCollection Is Nothing Then
+                m_cChildren = New ZalleviaAttachmentCategories(0, String.Empty, Me)
+            ElseIf m_cChildren Is Nothing Then
                 m_cChildren = New ZalleviaAttachmentCategories(ParentCollection.EntityID, _
                          ParentCollection.EntityName, Me)
             End If

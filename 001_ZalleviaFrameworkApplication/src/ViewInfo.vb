@@ -154,8 +154,8 @@ Public Class ViewInfo
     ''' Reads m_aRecipients directly, so recipients are not loaded here. Before EmailRecipients
     ''' has been read, the array holds one empty ToRecipient entry.
     ''' </summary>
-    Public Sub LoadEmailRecipientsToArrays(ByVal ToList() As String, ByVal CCList() As String, _
-        ByVal BCCList() As String)
+    Public Sub LoadEmailRecipientsToArrays(ByRef ToList() As String, ByRef CCList() As String, _
+        ByRef BCCList() As String)
         Dim udtRecipient As ViewEmailRecipient
         ReDim ToList(0)
         ReDim CCList(0)

@@ -49,8 +49,10 @@ Public Class ZalleviaAttachments
     Sub New(ByVal Application As ValroVan, ByVal EntityName As String, ByVal RecordID As Long, ByVal RecordName As String)
         m_App = Application
         ' The database prefix for attachments is looked up once and reused in every stored
-        ' procedure call.
+        ' procedure call, as "database..procedure".
         m_sTBPrefix = m_App.GetEntityBaseDatabase("Entity Attachments")
+        m_sAttachmentsSP = "spGetEntityAttachments"
+        m_sAttachmentFileSP = "spGetEntityAttachmentFileData"
         m_sEntityName = EntityName
         m_lEntityID = m_App.GetEntityID(EntityName)
         m_lEntityRecordID = RecordID
@@ -132,7 +134,7 @@ Public Class ZalleviaAttachments
     Public Sub Refresh()
         Dim sSQL As String
         Dim params(1) As System.Data.IDataParameter
-        sSQL = m_sTBPrefix & Chr(10) & m_sAttachmentsSP
+        sSQL = m_sTBPrefix & ".." & m_sAttachmentsSP
         Try
             params(0) = m_da.GetDataParameter("EntityID", SqlDbType.BigInt, EntityID)
             params(1) = m_da.GetDataParameter("EntityRecordID", SqlDbType.BigInt, Me.RecordID)
@@ -328,7 +330,7 @@ Public Class ZalleviaAttachments
             RaiseEvent StatusUpdate(Operation, AttachmentSubOperation.StoreAttachmentInDB, 55)
             ' Runs under the caller's transaction ID, so the file data and the attachment record
             ' are committed or rolled back together.
-            m_da.ExecuteNonQueryParametrized(Me.m_sTBPrefix & Chr(10) & "spupdEntityAttachmentFileData", CommandType.StoredProcedure, params, TransactionID)
+            m_da.ExecuteNonQueryParametrized(Me.m_sTBPrefix & "..spupdEntityAttachmentFileData", CommandType.StoredProcedure, params, TransactionID)
             RaiseEvent StatusUpdate(Operation, AttachmentSubOperation.StoreAttachmentInDB, 90)
             ' Only a procedure return value of exactly 1 counts as stored. Any other number, or a
             ' non-numeric value, returns False, and AddAttachment and UpdateFile then roll back
@@ -409,7 +411,7 @@ Public Class ZalleviaAttachments
         Dim ds As DataTable
         Dim params(0) As System.Data.IDataParameter
         params(0) = m_da.GetDataParameter("ID", SqlDbType.BigInt, ID)
-        Dim sSQL As String = m_sTBPrefix & Chr(10) & m_sAttachmentFileSP
+        Dim sSQL As String = m_sTBPrefix & ".." & m_sAttachmentFileSP
         'run the stored procedure
         Try
             ds = m_da.GetDataTableParametrized(sSQL, CommandType.StoredProcedure, params)
@@ -733,7 +735,7 @@ Public Class ZalleviaAttachments
         End If
         params(0) = m_da.GetDataParameter("ID", SqlDbType.BigInt, ID)
         Dim sLocalFile As String
-        Dim sSQL As String = m_sTBPrefix & Chr(10) & m_sAttachmentFileSP
+        Dim sSQL As String = m_sTBPrefix & ".." & m_sAttachmentFileSP
         'run the stored procedure
         Try
             ds = m_da.GetDataTableParametrized(sSQL, CommandType.StoredProcedure, params)

@@ -40,6 +40,26 @@ Public Class ApplicationTests
     End Sub
 
     <Fact>
+    Public Sub GroupedStatementsKeepTheirGroupingWhenCountedPagedOrReordered()
+        Dim stmt As New SQLStatement("SELECT Region, COUNT(*) AS Companies FROM vwCompanies WHERE Active = 1 GROUP BY Region HAVING COUNT(*) > 2 ORDER BY Region", Nothing)
+        Dim grouping As String = " GROUP BY Region HAVING COUNT(*) > 2"
+
+        Assert.EndsWith(grouping & ") a", stmt.GetRowCountSQL())
+        Assert.Contains(grouping & " ORDER BY Region", stmt.GetPageSQL(1, 20))
+        Assert.Contains(grouping & " )", stmt.GetPageSQL(2, 20, SQLPageMethod.OrderedView))
+        Assert.Contains(grouping & " ORDER BY Region", stmt.EnsureOrderByFieldsAreInSelect("Sales", "vwCompanies").SQL.Replace(Environment.NewLine, " "))
+    End Sub
+
+    <Fact>
+    Public Sub ColumnsNamedLikeKeywordsStayWholeInPagesAndReorderedStatements()
+        ' A column whose name starts with TOP is no TOP clause.
+        Assert.Contains("TopSeller, Name FROM", New SQLStatement("SELECT TopSeller, Name FROM vwCompanies ORDER BY Name", Nothing).GetPageSQL(1, 20))
+        ' Only a sort direction is cut from a sort field, not the letters of one inside its name.
+        Dim reordered As SQLStatement = New SQLStatement("SELECT Name FROM vwCompanies ORDER BY Description DESC, Cascade", Nothing).EnsureOrderByFieldsAreInSelect("Sales", "vwCompanies")
+        Assert.Contains("Name,Sales..vwCompanies.Description,Sales..vwCompanies.Cascade", reordered.SQL.Replace(Environment.NewLine, " "))
+    End Sub
+
+    <Fact>
     Public Sub AppendedFilterCannotEscapeAnOrInTheExistingWhere()
         Dim stmt As New SQLStatement("SELECT Region, COUNT(*) FROM vwCompanies WHERE Active = 1 OR Partner = 1 GROUP BY Region ORDER BY Region", Nothing)
         stmt.AppendFilterSQL("Country = 'NZ'")
@@ -84,6 +104,28 @@ Public Class ApplicationTests
         ' Changing the type discards the parameters.
         parser.CommandType = "recd"
         Assert.Equal(0, parser.Parameters.Count)
+    End Sub
+
+    <Fact>
+    Public Sub ViewRecipientsAreHandedBackInTheCallersLists()
+        Dim view As ViewInfo = CType(System.Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(ViewInfo)), ViewInfo)
+        Dim recipients() As ViewInfo.ViewEmailRecipient = {New ViewInfo.ViewEmailRecipient With {.EmailAddress = "ann@example.com"},
+            New ViewInfo.ViewEmailRecipient With {.EmailAddress = "bob@example.com", .RecipientType = ViewInfo.ViewEmailRecipientType.CCRecipient}}
+        GetType(ViewInfo).GetField("m_aRecipients", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(view, recipients)
+        Dim toList() As String = Nothing, ccList() As String = Nothing, bccList() As String = Nothing
+
+        view.LoadEmailRecipientsToArrays(toList, ccList, bccList)
+
+        Assert.Equal("ann@example.com", toList(0))
+        Assert.Equal("bob@example.com", ccList(0))
+        Assert.Null(bccList(0))
+    End Sub
+
+    <Fact>
+    Public Sub ACategoryMadeOnItsOwnHasItsOwnChildren()
+        Dim category As New ZalleviaAttachmentCategory(5, 0, "Contracts", "", False)
+        Assert.Same(category, category.Children.ParentCategory)
+        Assert.Equal(0, category.Children.Count)
     End Sub
 
     <Fact>
