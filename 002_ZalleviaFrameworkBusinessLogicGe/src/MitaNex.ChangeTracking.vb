@@ -353,11 +353,11 @@ Partial Public Class MitaNex
         Next
 
         If _isCreatePending Then
-            sMessage = "MODIFY"
-        ElseIf _deleteStarted Then
             sMessage = "ADD"
+        ElseIf _deleteStarted Then
+            sMessage = "DELETE"
         Else
-            sMessage = "UNCHANGED"
+            sMessage = "MODIFY"
         End If
 
         'the userecords collection is not passed as a param in the message. Instead, each client can

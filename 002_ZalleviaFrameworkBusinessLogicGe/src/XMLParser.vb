@@ -218,6 +218,9 @@ Public Class XMLParser
                                     ' culture when it is set.
                                     Dim xeEx As New XmlException(String.Format(CultureUtility.GetCultureLocal(StringDecoder.Decode("ᒪᓙᓝᓒᓏᓢᒰᓎᓗᓎᓛᓒᓌᒮᓗᓝᓒᓝᓢᒗᓁᒶᒵᒹᓊᓛᓜᓎᓛᒗᒹᓛᓘᓌᓎᓜᓜᒸᓋᓓᓎᓌᓝᒮᓕᓎᓖᓎᓗᓝᒗᒼᓞᓋᒽᓢᓙᓎᒽᓎᓡᓝ"), StringDecoder.Decode("ᒽᓑᓎᒉᒼᓞᓋᒖᒽᓢᓙᓎᒉᓤᒙᓦᒉᓒᓜᒉᓗᓘᓝᒉᓊᒉᒼᓞᓋᒖᒽᓢᓙᓎᒉᓘᓏᒉᓤᒚᓦᒗ"), UserCredential), strTempName, GE.EntityName))
                                     ExceptionManager.Publish(xeEx)
+                                    ' Its records are passed over, so that their fields and end
+                                    ' tags are not taken as this record's own.
+                                    XMLReader.ReadSubtree().Close()
                                 End If
                             End If
                         End If
@@ -248,8 +251,8 @@ Public Class XMLParser
     ''' in that record - only those to be changed.</param>
     ''' <returns>Returns True if successful, False if not.</returns>
     Private Function LoadGEFromXMLReader(ByVal XMLReader As XmlReader, ByVal aptSubType As ZalleviaSubTypeBase, ByVal MergeSubTypes As Boolean) As Boolean
-        ' Reads record elements until the subtype end tag, then removes stored records the XML
-        ' did not mention.
+        ' Reads record elements until the subtype end tag. Without merging, it then removes stored
+        ' records the XML did not mention; with merging, they remain.
         Dim glRecordID As Long
         Dim ge As MitaNexBase
 
@@ -317,9 +320,9 @@ Public Class XMLParser
         For nIdx As Integer = aptSubType.Count - 1 To 0 Step -1
             ' Iterating in reverse keeps RemoveAt from shifting indexes not yet visited. Only
             ' the marker field's presence is tested, not its value, and records with RecordID
-            ' <= 0 are always kept.
+            ' <= 0 are always kept, as is every record when merging.
             ge = aptSubType.Item(nIdx)
-            If ge.RecordID > 0 AndAlso ge.Fields.IndexOf(StringDecoder.Decode("ᓈᓡᒾᒹᒭᒪᒽᒮᒭᓈᒫᓂᓈᒸᒫᒳᒮᒬᒽᓈᒭᒪᒽᒪ")) < 0 Then
+            If Not MergeSubTypes AndAlso ge.RecordID > 0 AndAlso ge.Fields.IndexOf(StringDecoder.Decode("ᓈᓡᒾᒹᒭᒪᒽᒮᒭᓈᒫᓂᓈᒸᒫᒳᒮᒬᒽᓈᒭᒪᒽᒪ")) < 0 Then
                 ' a record which existed but was not part of the xml - delete it
                 aptSubType.RemoveAt(nIdx)
             End If
