@@ -9,8 +9,9 @@ Partial Friend Class FindDialog
 
 	''' <summary>
 	''' Builds one table and binds it to all five field combos, so every combo offers the same rows.
+	''' It runs once, when the dialog loads.
 	''' </summary>
-	Private Sub LoadFieldList() Handles cboOperator3.RowSelected
+	Private Sub LoadFieldList() Handles Me.Load
 
 		' fill the field combos
 		Dim dc As DataColumn
@@ -228,7 +229,7 @@ Partial Friend Class FindDialog
 	''' Each run builds new operator tables and points the fields at them. Anything still holding an
 	''' earlier table keeps the old rows.
 	''' </summary>
-	Private Sub LoadOperatorLists() Handles cboOperator4.RowSelected
+	Private Sub LoadOperatorLists() Handles Me.Load
 
 		Dim dc As DataColumn
 		Dim dr As DataRow

@@ -244,7 +244,9 @@ Partial Friend Class FindDialog
                     dt = _dataAction.GetDataTable(strSQL, IZalleviaDataAction.DSLCacheSetting.BypassCache)
                     If dt.Rows.Count = 1 Then
                         _selectedId = CLng(dt.Rows(0)(StringShifter.ShiftChars("ᒲᒭ")))
-                        _selectedValue = dt.Rows(0)(_displayText).ToString
+                        If _displayText <> "" Then
+                            _selectedValue = dt.Rows(0)(_displayText).ToString
+                        End If
                         Me.DialogResult = DialogResult.OK
                     ElseIf dt.Rows.Count = 0 Then
                         uTabFind.Tabs(StringShifter.ShiftChars("ᒻᓎᓜᓞᓕᓝ")).Enabled = False

@@ -413,7 +413,7 @@ Public Class SimpleSearch
         If WhereClause = "" AndAlso JoinClause = "" Then
 
             strSearchXml = m_objControl.GetEntityAttribute(EntityName, "FindRequiresFilter")
-            If Trim(strSearchXml) = "N" Then
+            If Trim(strSearchXml) = StringShifter.ShiftChars("ᒚ") Then
                 sMsg = FindConstants.GetFindRequiresFilterCaption()
             End If
         End If

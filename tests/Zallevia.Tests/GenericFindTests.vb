@@ -168,6 +168,11 @@ Public Class GenericFindTests
         Assert.EndsWith("(1=0 OR [ftINDEX].[MATCH_COUNT] > 0)", sql)
     End Sub
 
+    <Fact>
+    Public Sub AQuickSearchWithoutTermsRunsWhenTheEntityRequiresNoFilter()
+        Assert.Contains("vwAccounts", QuickSearchSQL("", "", "FindRequiresFilter", "N"))
+    End Sub
+
 #End Region
 
 #Region "Advanced find dialog (FindDialog) and its full-text joins (GenericFind)"
