@@ -362,7 +362,7 @@ Friend Class LoginDialog
 		End If
 	End Sub
 
-	Private Sub cmdDoServerDialog_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdDoServerDialog.Validating, cmdDoServerDialog.Click
+	Private Sub cmdDoServerDialog_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdDoServerDialog.Click
 		' The list comes from the configuration file. If it has no servers, the user is told to
 		' type a name instead.
 		Dim dlg As New ServerListDialog

@@ -117,6 +117,12 @@ Public Class LoginLicensingTests
                       messages += 1
                       open.Close()
                   ElseIf entries.Count > 0 Then
+                      ' Tabbing past the server list button opens nothing (after this tick, so that
+                      ' a message it opened would be answered by the next).
+                      open.BeginInvoke(Sub()
+                                           open.Controls.Find("cmdDoServerDialog", True)(0).Focus()
+                                           open.Controls.Find("txtUserName", True)(0).Focus()
+                                       End Sub)
                       CType(open.Controls.Find("optUntrusted", True)(0), RadioButton).Checked = True
                       open.Controls.Find("txtUserName", True)(0).Text = "login_active"
                       open.Controls.Find("txtPassword", True)(0).Text = entries.Dequeue()
