@@ -14,8 +14,7 @@ Public NotInheritable Class CountryMetadataSingleton
     ''' </summary>
     Private Shared m_CountryMetadataSingleton As New CountryMetadataSingleton()
     ''' <summary>
-    ''' Means a load was attempted, not that it succeeded. It is set in Finally, so a failed load
-    ''' also marks it True.
+    ''' Means the table was loaded. A failed load leaves it False, so the next call loads again.
     ''' </summary>
     Private Shared m_init As Boolean = False
     Private Shared SingletonLocker As New Object
@@ -77,12 +76,10 @@ Public NotInheritable Class CountryMetadataSingleton
                 ' The first caller's credentials decide which entities database supplies the
                 ' shared table.
                 countriesInternal = ctriesLoader.LoadCountriesMetadata(UserCredentials)
+                ' Set only after a load, so a failed load is tried again by the next call.
+                m_init = True
             Catch ex As Exception
                 Throw
-            Finally
-                ' Set even on failure, so a failed load is not retried until Instance(True) clears
-                ' the flag.
-                m_init = True
             End Try
         End SyncLock
         Return countriesInternal

@@ -21,7 +21,7 @@ Public NotInheritable Class CultureStringMetadataSingleton
     Private Shared ms_instance As New CultureStringMetadataSingleton
 
     ''' <summary>
-    ''' True once a load has been attempted. Setting it back to False makes the next
+    ''' True once a load has succeeded. Setting it back to False makes the next
     ''' getMetadataDataSet call load again.
     ''' </summary>
     Private Shared m_reloading As Boolean = False
@@ -62,7 +62,7 @@ Public NotInheritable Class CultureStringMetadataSingleton
         ' otherwise read-write lock needed
 
         If m_reloading Then
-            ' Once a load has been attempted, this path returns without taking the lock.
+            ' Once a load has succeeded, this path returns without taking the lock.
             Return m_tblMetadata
         End If
 
@@ -79,12 +79,10 @@ Public NotInheritable Class CultureStringMetadataSingleton
                     ' The view covers only the current rows of table 0, sorted on one column.
                     ' The lookup by culture string name searches this view.
                     m_tmpdvMetaData = New DataView(m_tblMetadata.Tables(0), String.Empty, StringDecoder.Decode("ᒷᓊᓖᓎ"), DataViewRowState.CurrentRows)
+                    ' Set only after a load, so a failed load is tried again by the next caller.
+                    m_reloading = True
                 Catch ex As Exception
                     Throw
-                Finally
-                    ' Set even when loading throws, so a failed load is not retried until a
-                    ' reload is requested. The exception still reaches the caller.
-                    m_reloading = True
                 End Try
             End If
         End SyncLock

@@ -16,7 +16,7 @@ Public NotInheritable Class MetadataSingleton
 
     Private Shared ms_instance As New MetadataSingleton
     ''' <summary>
-    ''' True once a load has been attempted. Instance(True) sets it back to False so that the
+    ''' True once a load has succeeded. Instance(True) sets it back to False so that the
     ''' next getMetadataDataSet call reloads.
     ''' </summary>
     Private Shared m_reloading As Boolean = False
@@ -60,13 +60,10 @@ Public NotInheritable Class MetadataSingleton
                     Dim c As New MetadataSchemaBuilder
                     m_tblMetadata = c.GetMetadataDataSet(UserCredential)
                     c = Nothing
+                    ' Set only after a load, so a failed load is tried again by the next caller.
+                    m_reloading = True
                 Catch ex As Exception
                     Throw
-                Finally
-                    ' Set even when loading throws, so the error reaches only the caller that
-                    ' triggered the load. Later callers get the previous DataSet, or Nothing
-                    ' if none was ever loaded.
-                    m_reloading = True
                 End Try
             End If
         End SyncLock

@@ -140,9 +140,9 @@ Public Module CultureUtility
                     ' check further down throws and no culture string is created.
                     If strName.Length > 0 Then
                         Dim EMD As EntityLevelMetaData = MetadataSingleton.Instance.EntityMetaData(ENTITY_CULTUREREPOSITORYCATEGORY, UserCredentials)
-                        Dim strSQL As String = EMD.BaseDatabase + "." + EMD.BaseView + "." + FLD_NAME + "=" + strName.Replace("'", "''") + "'"
+                        Dim strSQL As String = "SELECT " + FLD_ID + " FROM " + EMD.BaseDatabase + ".." + EMD.BaseView + " WHERE " + FLD_NAME + "=@" + FLD_NAME
 
-                        Dim oscalar As Object = da.ExecuteScalar(strSQL, IZalleviaDataAction.DSLCacheSetting.Use)
+                        Dim oscalar As Object = da.ExecuteScalarParametrized(strSQL, CommandType.Text, New IDataParameter() {da.GetDataParameter("@" + FLD_NAME, SqlDbType.NVarChar, 100, strName)})
                         ' A non-numeric result, such as Nothing or DBNull, means the category
                         ' was not found, so it is created with the stored procedure.
                         If IsNumeric(oscalar) Then
@@ -155,11 +155,11 @@ Public Module CultureUtility
                             ' gives five parameters, at indexes 0 to 4.
                             Dim arParams(4) As IDataParameter
 
-                            arParams(0) = da.GetDataParameter("@" + FLD_ID + "=", SqlDbType.Int)
+                            arParams(0) = da.GetDataParameter("@" + FLD_ID, SqlDbType.Int)
                             arParams(0).Direction = ParameterDirection.Output
-                            arParams(1) = da.GetDataParameter("@" + FLD_NAME + "=", SqlDbType.NVarChar, 100, strName)
-                            arParams(2) = da.GetDataParameter("@ApplicationID=", SqlDbType.Int, -1)
-                            arParams(3) = da.GetDataParameter("@" + FLD_PARENTCATEGORYSTRUCTUREID + "=", SqlDbType.Int, -1)
+                            arParams(1) = da.GetDataParameter("@" + FLD_NAME, SqlDbType.NVarChar, 100, strName)
+                            arParams(2) = da.GetDataParameter("@ApplicationID", SqlDbType.Int, -1)
+                            arParams(3) = da.GetDataParameter("@" + FLD_PARENTCATEGORYSTRUCTUREID, SqlDbType.Int, -1)
                             arParams(4) = da.GetDataParameter("@" + FLD_SYSTEMCOMMENTS, SqlDbType.NVarChar, -1, "Auto created by CultureUtility.GetCultureLocal on " + Now.ToString())
 
                             If transactionID.Length = 0 Then
@@ -192,13 +192,13 @@ Public Module CultureUtility
                     Dim sql As String = .BaseDatabase & DOT & .spCreateRecord
                     Dim arParams(4) As IDataParameter
                     ' create the new Culture string from spCreateRecord.
-                    arParams(0) = da.GetDataParameter("@" + FLD_ID + "=", SqlDbType.BigInt)
+                    arParams(0) = da.GetDataParameter("@" + FLD_ID, SqlDbType.BigInt)
                     arParams(0).Direction = ParameterDirection.Output
 
-                    arParams(1) = da.GetDataParameter("@" + FLD_NAME + "=", SqlDbType.NVarChar, 150, CultureStringName)
-                    arParams(2) = da.GetDataParameter("@" + FLD_DEFAULTENGLISHSTR + "=", SqlDbType.NVarChar, 1000, BaseString)
+                    arParams(1) = da.GetDataParameter("@" + FLD_NAME, SqlDbType.NVarChar, 150, CultureStringName)
+                    arParams(2) = da.GetDataParameter("@" + FLD_DEFAULTENGLISHSTR, SqlDbType.NVarChar, 1000, BaseString)
                     arParams(3) = da.GetDataParameter("@" + FLD_SYSTEMCOMMENTS, SqlDbType.NVarChar, -1, "Auto created by CultureUtility.GetCultureLocal on " + Now.ToString())
-                    arParams(4) = da.GetDataParameter("@" + FLD_CULTURESTRINGCATEGORYID + "=", SqlDbType.Int, mMissingCultureStrCategoryId)
+                    arParams(4) = da.GetDataParameter("@" + FLD_CULTURESTRINGCATEGORYID, SqlDbType.Int, mMissingCultureStrCategoryId)
 
                     If transactionID.Length = 0 Then
                         transactionID = da.BeginTransaction(True)
@@ -220,13 +220,12 @@ Public Module CultureUtility
                         Dim localizedSql As String = .BaseDatabase & DOT & .spCreateRecord
                         ' Declared by upper bound: six parameters, at indexes 0 to 5.
                         Dim localizedParams(5) As IDataParameter
-                        localizedParams(0) = da.GetDataParameter("@" + FLD_ID + "=", SqlDbType.BigInt)
+                        localizedParams(0) = da.GetDataParameter("@" + FLD_ID, SqlDbType.BigInt)
                         localizedParams(0).Direction = ParameterDirection.Output
-                        localizedParams(1) = da.GetDataParameter("@" + FLD_CULTUREREPOSITORYID + "=", SqlDbType.BigInt, lCultureStringId)
+                        localizedParams(1) = da.GetDataParameter("@" + FLD_CULTUREREPOSITORYID, SqlDbType.BigInt, lCultureStringId)
 
-                        localizedParams(2) = da.GetDataParameter("@" + FLD_CULTUREID + "=", SqlDbType.Int)
-                        localizedParams(2).Direction = ParameterDirection.Output
-                        localizedParams(3) = da.GetDataParameter("@" + FLD_CULTURELOCALSTRING + "=", SqlDbType.Int, CultureID)
+                        localizedParams(2) = da.GetDataParameter("@" + FLD_CULTUREID, SqlDbType.Int, CultureID)
+                        localizedParams(3) = da.GetDataParameter("@" + FLD_CULTURELOCALSTRING, SqlDbType.Int, CultureID)
 
                         localizedParams(4) = da.GetDataParameter("@" + FLD_LOCALSTRING, SqlDbType.NVarChar, -1, BaseString)
                         localizedParams(5) = da.GetDataParameter("@" + FLD_SYSTEMCOMMENTS, SqlDbType.NVarChar, -1, "")

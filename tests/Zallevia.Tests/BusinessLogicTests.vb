@@ -103,6 +103,14 @@ Public Class BusinessLogicTests
     End Sub
 
     <Fact>
+    Public Sub CountriesAreLoadedAgainAfterALoadThatFailed()
+        Assert.NotNull(CountryMetadataSingleton.Instance(True))
+        Assert.ThrowsAny(Of Exception)(Function() CountryMetadataSingleton.Instance.GetCountryName("NZ", Credentials(1)))
+
+        Assert.Equal("New Zealand", CountryMetadataSingleton.Instance.GetCountryName("NZ", Server.Credentials("ZalleviaEntities")))
+    End Sub
+
+    <Fact>
     Public Sub CountriesAreFoundByTrimmedCodeWithoutRegardToCase()
         Dim countries As DataTable = Columns(Columns(New DataTable(), GetType(Long), "ID", "ZalleviaCountryID"), GetType(String), "ISOCode", "CountryName", "Country", "TelephoneCode")
         countries.PrimaryKey = New DataColumn() {countries.Columns("ID")}
