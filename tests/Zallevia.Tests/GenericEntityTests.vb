@@ -133,6 +133,36 @@ Public Class GenericEntityTests
         Assert.Equal("Chips", copy.SubTypes(Lines)(0).GetValue("Item"))
     End Sub
 
+    Private Shared Function XmlField(ByVal Name As String, ByVal Value As String) As String
+        Return "<" & FieldWord & " " & NameWord & "=""" & Name & """>" & Value & "</" & FieldWord & ">"
+    End Function
+
+    <Fact>
+    Public Sub AnUnknownSubTypeIsPassedOverAndMergedSubRecordsTheXmlLeavesOutRemain()
+        Dim subTypeWord As String = Hidden("ᒼᒾᒫᒽᓂᒹᒮ")
+        ' The records of a sub-type the entity does not know neither fill the order nor end it.
+        Dim unknown As String = "<" & ObjectWord & ">" & XmlField("Title", "Kept") &
+            "<" & subTypeWord & " " & NameWord & "=""No Such Lines""><" & ObjectWord & ">" & XmlField("Item", "Stray") & "</" & ObjectWord & "></" & subTypeWord & ">" &
+            XmlField("Qty", "5") & "</" & ObjectWord & ">"
+        Dim ge As MitaNexBase = mApp.GetEntityObject(Orders, -1)
+        Assert.True(New XMLParser().LoadGEFromXMLString(unknown, ge))
+        Assert.Equal("5", CStr(ge.GetValue("Qty")))
+        Assert.True(ge.Fields.IndexOf("Item") < 0)
+
+        ' Merged, the stored line the XML leaves out remains; the line it names takes its values.
+        Dim order As MitaNexBase = mApp.GetEntityObject(Orders, -1)
+        For Each id As Long In {71L, 72L}
+            Dim line As MitaNexBase = order.SubTypes(Lines).Add()
+            line.SetValue("Item", "Line " & id)
+            GetType(MitaNexBase).GetMethod("SetRecordID", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(line, New Object() {id})
+        Next
+        Dim merge As String = "<" & ObjectWord & "><" & subTypeWord & " " & NameWord & "=""" & Lines & """><" & ObjectWord & " " & Hidden("ᒲᒭ") & "=""71"">" &
+            XmlField("Qty", "9") & "</" & ObjectWord & "></" & subTypeWord & "></" & ObjectWord & ">"
+        Assert.True(New XMLParser().LoadGEFromXMLString(merge, order, True))
+        Assert.Equal(2, order.SubTypes(Lines).Count)
+        Assert.Equal("9", CStr(order.SubTypes(Lines)(0).GetValue("Qty")))
+    End Sub
+
 #End Region
 
 #Region "The legacy text form"
@@ -185,36 +215,6 @@ Public Class GenericEntityTests
 
         Assert.Equal("12", ge.GetValue("Qty"))
         Assert.Equal(2, ge.Fields.Count)
-    End Sub
-
-    Private Shared Function XmlField(ByVal Name As String, ByVal Value As String) As String
-        Return "<" & FieldWord & " " & NameWord & "=""" & Name & """>" & Value & "</" & FieldWord & ">"
-    End Function
-
-    <Fact>
-    Public Sub AnUnknownSubTypeIsPassedOverAndMergedSubRecordsTheXmlLeavesOutRemain()
-        Dim subTypeWord As String = Hidden("ᒼᒾᒫᒽᓂᒹᒮ")
-        ' The records of a sub-type the entity does not know neither fill the order nor end it.
-        Dim unknown As String = "<" & ObjectWord & ">" & XmlField("Title", "Kept") &
-            "<" & subTypeWord & " " & NameWord & "=""No Such Lines""><" & ObjectWord & ">" & XmlField("Item", "Stray") & "</" & ObjectWord & "></" & subTypeWord & ">" &
-            XmlField("Qty", "5") & "</" & ObjectWord & ">"
-        Dim ge As MitaNexBase = mApp.GetEntityObject(Orders, -1)
-        Assert.True(New XMLParser().LoadGEFromXMLString(unknown, ge))
-        Assert.Equal("5", CStr(ge.GetValue("Qty")))
-        Assert.True(ge.Fields.IndexOf("Item") < 0)
-
-        ' Merged, the stored line the XML leaves out remains; the line it names takes its values.
-        Dim order As MitaNexBase = mApp.GetEntityObject(Orders, -1)
-        For Each id As Long In {71L, 72L}
-            Dim line As MitaNexBase = order.SubTypes(Lines).Add()
-            line.SetValue("Item", "Line " & id)
-            GetType(MitaNexBase).GetMethod("SetRecordID", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(line, New Object() {id})
-        Next
-        Dim merge As String = "<" & ObjectWord & "><" & subTypeWord & " " & NameWord & "=""" & Lines & """><" & ObjectWord & " " & Hidden("ᒲᒭ") & "=""71"">" &
-            XmlField("Qty", "9") & "</" & ObjectWord & "></" & subTypeWord & "></" & ObjectWord & ">"
-        Assert.True(New XMLParser().LoadGEFromXMLString(merge, order, True))
-        Assert.Equal(2, order.SubTypes(Lines).Count)
-        Assert.Equal("9", CStr(order.SubTypes(Lines)(0).GetValue("Qty")))
     End Sub
 
 #End Region
