@@ -150,11 +150,13 @@ Public Class ZalleviaAttachmentCategory
             ' categories added to it get this category's ID as their ParentID. It holds no
             ' items until LoadCategoryData or Add fills it. A category made with the public
             ' constructor has no parent collection, so its children name no entity.
-            If m_cChildren Is Nothing AndAlso ParentCollection Is Nothing Then
-                m_cChildren = New ZalleviaAttachmentCategories(0, String.Empty, Me)
-            ElseIf m_cChildren Is Nothing Then
-                m_cChildren = New ZalleviaAttachmentCategories(ParentCollection.EntityID, _
-                         ParentCollection.EntityName, Me)
+            If m_cChildren Is Nothing Then
+                If ParentCollection Is Nothing Then
+                    m_cChildren = New ZalleviaAttachmentCategories(0, String.Empty, Me)
+                Else
+                    m_cChildren = New ZalleviaAttachmentCategories(ParentCollection.EntityID, _
+                             ParentCollection.EntityName, Me)
+                End If
             End If
             Return m_cChildren
         End Get
