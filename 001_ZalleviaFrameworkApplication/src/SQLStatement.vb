@@ -507,6 +507,7 @@ Public Class SQLStatement
             Dim strOrderByClause As String
             Dim strWhereClause As String
             Dim strSelectList As String
+            Dim strFromClause As String
             Dim IIndex As Integer
             If Me.ORDERBYClause Is Nothing OrElse Me.ORDERBYClause.Text.Trim.Length = 0 Then
                 ' Without an ORDER BY, the source must expose an ID column, because TOP and
@@ -553,13 +554,21 @@ Public Class SQLStatement
                 lTopCount = PageSize * PageIndex
                 strSelectList = Me.SELECTClause.Text
             End If
+            ' DISTINCT runs in a derived table, ahead of TOP and the row numbers, so TOP stays
+            ' next to SELECT and no page repeats a row.
+            strFromClause = Me.FROMClause.Text()
+            If SelectsDistinct() Then
+                strFromClause = "(SELECT " & strSelectList & " FROM " & strFromClause & strWhereClause & ") DistinctRows"
+                strSelectList = " *"
+                strWhereClause = ""
+            End If
 
             ' The first page needs no row numbers, so it has no RowNumber_x column. Later
             ' pages return RowNumber_x with every row through SELECT *.
             If PageIndex = 1 Then
 
                 strSQL = "SELECT TOP " & lTopCount & Environment.NewLine & strSelectList & _
-                        " FROM " & Me.FROMClause.Text() & strWhereClause & strOrderByClause
+                        " FROM " & strFromClause & strWhereClause & strOrderByClause
 
             Else
 
@@ -568,7 +577,7 @@ Public Class SQLStatement
                 strDynamicSqlSubQuery = "SELECT TOP " & lTopCount & Environment.NewLine & _
                         " ROW_NUMBER() OVER(" & strOrderByClause & ") RowNumber_x," & Environment.NewLine
 
-                strDynamicSqlSubQuery &= strSelectList & " FROM " & Me.FROMClause.Text() & _
+                strDynamicSqlSubQuery &= strSelectList & " FROM " & strFromClause & _
                                 strWhereClause & strOrderByClause
 
                 ' Earlier pages are skipped by row number. PageSize 20 and PageIndex 3 give an
@@ -599,6 +608,8 @@ Public Class SQLStatement
             Dim strSQL As String
             Dim strOrderByClause As String
             Dim strWhereClause As String
+            Dim strSelectList As String
+            Dim strFromClause As String
 
             If Me.ORDERBYClause Is Nothing OrElse Me.ORDERBYClause.Text.Trim.Length = 0 Then
                 strOrderByClause = "ORDER BY ID"   ' assume a natural order in this instance
@@ -611,13 +622,21 @@ Public Class SQLStatement
                 strWhereClause = " WHERE " & Me.WHEREClause.Text
             End If
             strWhereClause &= GetGroupingSQL()
+            ' DISTINCT runs in a derived table, ahead of the row numbers, so no page repeats a row.
+            strSelectList = Me.SELECTClause.Text
+            strFromClause = Me.FROMClause.Text()
+            If SelectsDistinct() Then
+                strFromClause = "(SELECT " & strSelectList & " FROM " & strFromClause & strWhereClause & ") DistinctRows"
+                strSelectList = "*"
+                strWhereClause = ""
+            End If
 
             ' BETWEEN is inclusive, so page 3 of 20 asks for __RowNumber 41 to 60. The final
             ' ORDER BY runs against Ordered_View, so its stripped names must be output columns
             ' of the SELECT clause. __RowNumber comes back with every row.
-            strSQL = "WITH Ordered_View AS" & vbCrLf & " (SELECT " & Me.SELECTClause.Text & _
+            strSQL = "WITH Ordered_View AS" & vbCrLf & " (SELECT " & strSelectList & _
                    ", " & vbCrLf & " ROW_NUMBER() OVER (" & strOrderByClause & ") as __RowNumber" & vbCrLf & " FROM " & _
-                   Me.FROMClause.Text() & strWhereClause & _
+                   strFromClause & strWhereClause & _
                    " ) " & vbCrLf & " SELECT * " & vbCrLf & " FROM Ordered_View " & vbCrLf & " WHERE __RowNumber between " & _
                    ((PageIndex - 1) * PageSize + 1) & " and " & PageIndex * PageSize & _
                    " " & vbCrLf & " " & strOrderByClause & vbCrLf
@@ -642,6 +661,14 @@ Public Class SQLStatement
             str = str & " HAVING " & HAVINGClause.Text
         End If
         Return str
+    End Function
+
+    ''' <summary>
+    ''' True when the select list starts with DISTINCT.
+    ''' </summary>
+    Private Function SelectsDistinct() As Boolean
+        Dim str As String = SELECTClause.Text.Trim
+        Return str.Length > 8 AndAlso String.Compare(str.Substring(0, 8), "DISTINCT", True) = 0 AndAlso Char.IsWhiteSpace(str(8))
     End Function
 
     Private m_DataAction As DataServices.DataAction

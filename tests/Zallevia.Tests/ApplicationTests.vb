@@ -37,6 +37,13 @@ Public Class ApplicationTests
         Dim ordered As String = New SQLStatement("SELECT Name FROM vwCompanies", Nothing).GetPageSQL(3, 20, SQLPageMethod.OrderedView)
         Assert.Contains("ROW_NUMBER() OVER (ORDER BY ID) as __RowNumber", ordered)
         Assert.Contains("WHERE __RowNumber between 41 and 60", ordered)
+
+        ' DISTINCT runs in a derived table, ahead of TOP and the row numbers.
+        Dim distinct As New SQLStatement("SELECT DISTINCT Region FROM vwCompanies WHERE Active = 1 ORDER BY Region", Nothing)
+        Dim rows As String = "* FROM (SELECT DISTINCT Region FROM vwCompanies WHERE Active = 1) DistinctRows"
+        Assert.Equal("SELECT TOP 20" & Environment.NewLine & " " & rows & " ORDER BY Region", distinct.GetPageSQL(1, 20))
+        Assert.Contains("RowNumber_x," & Environment.NewLine & " " & rows & " ORDER BY Region)", distinct.GetPageSQL(2, 20))
+        Assert.Contains("(SELECT *, " & vbCrLf & " ROW_NUMBER() OVER (ORDER BY Region) as __RowNumber" & vbCrLf & " FROM (SELECT DISTINCT", distinct.GetPageSQL(2, 20, SQLPageMethod.OrderedView))
     End Sub
 
     <Fact>
